@@ -223,7 +223,7 @@ Public Class dCCIS
 
     End Function
 
-    Public Function GetCCIS(ByVal fileType As String, ByVal fileCode As String) As lorvaVikSs
+    Public Function GetCCIS(ByVal fileType As String, ByVal fileCode As String) As cCCISs
 
         Try
             Using command = NewSqlCommand(_getCCISByFileType)
@@ -273,9 +273,9 @@ Public Class dCCIS
     ''' Returns an empty collection, never Nothing, when no staged row matches the file type and
     ''' code.
     ''' </summary>
-    Private Function DataReaderToCCISs(ByVal reader As Database_Base_Class.Database.DataReader) As lorvaVikSs
+    Private Function DataReaderToCCISs(ByVal reader As Database_Base_Class.Database.DataReader) As cCCISs
 
-        Dim tccisCollection As New lorvaVikSs
+        Dim tccisCollection As New cCCISs
         Try
             Do While reader.Read
                 Dim tccis As New cCCIS

@@ -42,7 +42,8 @@ Public Class dCitation
 
     Public Function UpdateCitationSendToTCATSFlag(ByVal citationID As Int64) As Boolean
         Try
-            Using cmd As DataCommand = NewSqlCommand(_updateCitationSendToTCATSFlag)
+            Using cmd As DataCommand = NewSqlCommand(_updateCitationSendToTCATSFlagByCitationID)
+                cmd.NewParameter.Int64Parameter("@CitationID", citationID)
                 Return cmd.ExecuteNonQuery <> 0
             End Using
         Catch ex As Exception

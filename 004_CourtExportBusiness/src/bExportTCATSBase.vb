@@ -337,7 +337,7 @@ Public MustInherit Class bExportTCATSBase
     End Function
 
     ' Clear existing records in the export report data table for this export type
-    Private Function ClearExportReportTables() As Boolean
+    Protected Function ClearExportReportTables() As Boolean
 
         Try
 
