@@ -50,6 +50,8 @@ Public Class dCCISProgressDocketDetail
         sqlQueryText = sqlQueryText.Replace("@DocketDate", params(C_DocketDate))
         sqlQueryText = sqlQueryText.Replace("@DocketCodeID", params(C_DocketCodeID))
         sqlQueryText = sqlQueryText.Replace("@CreateDate", params(C_CreateDate))
+        ' The delete form keeps the stored WHERE; the deleted docket has no ID left to bind.
+        sqlQueryText = sqlQueryText.Replace("@CaseDocketID", "0")
 
         Try
             Dim result As New DataTable("CCISProgressDocketFile")
