@@ -56,7 +56,6 @@ Public Class bExportTCATS
                     RaiseEvent ProgressMessage("Loading " & sReportType & " Report Data...", "")
                     StageReportData(sCode, sReportType, bTraffic)
                     WriteReportFile(sCode, sReportType)
-                    If sCode = "cit" Then bCitation.UpdateCitationSendToTCATSFlag()
                 End If
             Next
 
@@ -125,6 +124,9 @@ Public Class bExportTCATS
             Select Case sCode
                 Case "cit"
                     bCitation.UpdateCitation(iTCATSID, 0, tExport.ExportKeyID)
+                    ' Only the citation sent; the all-rows form would also clear citations of the
+                    ' other court type that this run did not export.
+                    bCitation.UpdateCitationSendToTCATSFlag(tExport.ExportKeyID)
                 Case "dis"
                     bCitation.UpdateDisposition(0, tExport.ExportKeyID)
                 Case Else

@@ -362,8 +362,9 @@ Public MustInherit Class bExportTCATSBase
 
             Using dExportReport As New dExportReport(ConfigurationManager.AppSettings("ConnectionString"))
 
-                ' The count covers "TCATS" whatever msExportType holds.
-                Return dExportReport.GetReportCount("TCATS")
+                ' Counts today's runs of this export type, as the CCIS base does, so a later run
+                ' the same day gets a new file name instead of overwriting the earlier file.
+                Return dExportReport.GetReportCount(msExportType)
             End Using
         Catch ex As Exception
 
