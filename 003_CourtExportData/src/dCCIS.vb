@@ -509,12 +509,13 @@ Public Class dCCIS
                 command.NewParameter.Int64Parameter("@casePartyID", sourceTableID)
                 Using reader = command.ExecuteReader
                     If reader.Read Then
-                        ' The key is 50 characters: the case number padded to 20, then the
-                        ' attorney's CasePartyID and the client's PartyID, each zero-filled to 15.
+                        ' The key is 65 characters: the case number padded to 20, then the
+                        ' attorney's CasePartyID, the attorney's PartyID and the client's PartyID,
+                        ' each zero-filled to 15, as the delete keys built from OldXml.
                         recordKey = reader.ReadString("UniformCaseNumber").PadRight(20) _
                         & reader.ReadInt64("CasePartyID").ToString.PadLeft(15, "0"c) _
+                        & reader.ReadInt64("AttPartyID").ToString.PadLeft(15, "0"c) _
                         & reader.ReadInt64("ClientPartyID").ToString.PadLeft(15, "0"c)
-                        reader.ReadInt64("AttPartyID").ToString.PadLeft(15, "0"c)
                         fileCode = reader.ReadString("FileCode")
                         Return True
                     Else

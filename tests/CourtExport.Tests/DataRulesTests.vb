@@ -1,0 +1,56 @@
+Imports Court.Export.Business
+Imports Database_Base_Class.Database
+Imports Xunit
+
+''' <summary>What DataReader gives for NULL and how it fails, and marking one citation as sent.</summary>
+<Collection("InProcess")>
+Public Class DataRulesTests
+    Private ReadOnly _db As SharedDatabase
+
+    Public Sub New(db As SharedDatabase)
+        _db = db
+    End Sub
+
+    Private Const RowSql As String = "SELECT NULL AS Missing, 'x' AS Word, 3000000000 AS Big, 'yes' AS Answer"
+
+    <Fact>
+    Public Sub NullReadsAsEachTypesDefault()
+        Using core As New DataModuleCore(_db.ConnectionString), command = core.NewSqlCommand(RowSql), reader = command.ExecuteReader()
+            Assert.True(reader.Read())
+            Assert.Equal(-1, reader.ReadInt32("Missing"))
+            Assert.Equal(-1L, reader.ReadInt64("Missing"))
+            Assert.Equal("", reader.ReadString("Missing"))
+            Assert.Equal(0D, reader.ReadDecimal("Missing"))
+            Assert.Equal(Date.MinValue, reader.ReadDateTime("Missing"))
+            Assert.False(reader.ReadBoolean("Missing"))
+            Assert.Null(reader.ReadBytes("Missing"))
+            Assert.Null(reader.ReadColumn("Missing"))
+            Assert.Equal(DayOfWeek.Friday, reader.ReadEnum("Missing", GetType(DayOfWeek), DayOfWeek.Friday))
+            Assert.Equal(7, reader.ReadInt32("Missing", 7))
+            Assert.Equal("x", reader.ReadString("Word", "default"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BadReadsFailAsDataException()
+        Using core As New DataModuleCore(_db.ConnectionString), command = core.NewSqlCommand(RowSql), reader = command.ExecuteReader()
+            Assert.True(reader.Read())
+            Assert.Throws(Of DataException)(Function() reader.ReadInt32("Big"))
+            Assert.Throws(Of DataException)(Function() reader.ReadBoolean("Answer"))
+            Assert.Throws(Of DataException)(Function() reader.ReadString("NoSuchColumn"))
+            Assert.Contains("Unhandled database type", Assert.Throws(Of DataException)(Function() reader.ReadColumn("Big")).Message)
+            reader.Close()
+            Assert.Contains("Datareader Not Open", Assert.Throws(Of DataException)(Function() reader.ReadString("Word")).Message)
+            Assert.Throws(Of DataException)(Function() reader.ReadDateTime("Word"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MarkingOneCitationSentLeavesTheOthers()
+        _db.Execute("UPDATE tblCitation SET SendToTCATS = 1")
+        Assert.True(bCitation.UpdateCitationSendToTCATSFlag(2))
+        ' Citation 4 has errors and is not marked.
+        Assert.False(bCitation.UpdateCitationSendToTCATSFlag(4))
+        Assert.Equal({"1|1", "2|0", "3|1", "4|1"}, _db.Rows("SELECT CitationID, SendToTCATS FROM tblCitation ORDER BY CitationID").Select(Function(r) r(0) & "|" & r(1)))
+    End Sub
+End Class
