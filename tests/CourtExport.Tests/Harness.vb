@@ -46,17 +46,26 @@ Public Class TestDatabase
         End Get
     End Property
 
-    Public Sub Execute(sql As String)
+    ''' <summary>Runs SQL whose values are passed as @p0, @p1, ...</summary>
+    Public Sub Execute(sql As String, ParamArray values As Object())
         Using connection As New SqlConnection(ConnectionString), command As New SqlCommand(sql, connection)
+            AddValues(command, values)
             connection.Open()
             command.ExecuteNonQuery()
         End Using
     End Sub
 
+    Private Shared Sub AddValues(command As SqlCommand, values As Object())
+        For i = 0 To values.Length - 1
+            command.Parameters.AddWithValue("@p" & i, values(i))
+        Next
+    End Sub
+
     ''' <summary>Every row, each value as text (NULL as Nothing).</summary>
-    Public Function Rows(sql As String) As List(Of String())
+    Public Function Rows(sql As String, ParamArray values As Object()) As List(Of String())
         Dim result As New List(Of String())
         Using connection As New SqlConnection(ConnectionString), command As New SqlCommand(sql, connection)
+            AddValues(command, values)
             connection.Open()
             Using reader = command.ExecuteReader()
                 While reader.Read()
@@ -146,6 +155,6 @@ Public Class ProgramRun
 
     ''' <summary>ExportType|LogText of every tblExportHistory row after the given ID.</summary>
     Public Function History(Optional afterID As Integer = 0) As List(Of String)
-        Return Rows("SELECT ExportType, LogText FROM tblExportHistory WHERE ExportHistoryID > " & afterID & " ORDER BY ExportHistoryID").Select(Function(r) r(0) & "|" & r(1)).ToList()
+        Return Rows("SELECT ExportType, LogText FROM tblExportHistory WHERE ExportHistoryID > @p0 ORDER BY ExportHistoryID", afterID).Select(Function(r) r(0) & "|" & r(1)).ToList()
     End Function
 End Class

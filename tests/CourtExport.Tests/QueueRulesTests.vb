@@ -17,8 +17,8 @@ Public Class QueueRulesTests
     End Sub
 
     Private Sub AddAudit(table As String, id As Integer, parentID As Integer, action As String, oldXml As String, newXml As String, createDate As String)
-        _db.Execute("INSERT INTO tblAudit (SourceTableName, SourceTableID, ParentTableName, ParentTableID, [Action], OldXml, NewXml, OBTS, CreateDate) VALUES ('" &
-                    table & "', " & id & ", 'tblCase', " & parentID & ", '" & action & "', '" & oldXml & "', '" & newXml & "', 0, '" & createDate & "')")
+        _db.Execute("INSERT INTO tblAudit (SourceTableName, SourceTableID, ParentTableName, ParentTableID, [Action], OldXml, NewXml, OBTS, CreateDate) VALUES (@p0, @p1, 'tblCase', @p2, @p3, @p4, @p5, 0, @p6)",
+                    table, id, parentID, action, oldXml, newXml, Date.Parse(createDate, Globalization.CultureInfo.InvariantCulture))
     End Sub
 
     ''' <summary>Empties the queue and loads it from the audit rows of the given days.</summary>
@@ -30,7 +30,7 @@ Public Class QueueRulesTests
 
     ''' <summary>UpdateType|SortDateTime of the queued rows of one file type and source row.</summary>
     Private Function Queued(fileType As String, sourceID As Integer) As List(Of String)
-        Return _db.Rows("SELECT UpdateType, SortDateTime FROM tblCCIS30 WHERE FileType = '" & fileType & "' AND SourceTableID = " & sourceID & " ORDER BY CCIS30ID").
+        Return _db.Rows("SELECT UpdateType, SortDateTime FROM tblCCIS30 WHERE FileType = @p0 AND SourceTableID = @p1 ORDER BY CCIS30ID", fileType, sourceID).
             Select(Function(r) r(0) & "|" & r(1)).ToList()
     End Function
 

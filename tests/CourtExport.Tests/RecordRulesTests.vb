@@ -61,7 +61,7 @@ Public Class RecordRulesTests
         Assert.Equal({"cv" & today & "id011001.99", "out/cv" & today & "id011001.99"}, {export.sFileName, export.sFileNameFullPath})
 
         For i = 1 To 12
-            _db.Execute("INSERT INTO tblExportReport (ExportRunDate, ExportType, FormatType) VALUES ('" & Date.Today.ToString("yyyy-MM-dd") & " 00:00:00', 'CCIS3.0_', 'COMPLETE')")
+            _db.Execute("INSERT INTO tblExportReport (ExportRunDate, ExportType, FormatType) VALUES (@p0, 'CCIS3.0_', 'COMPLETE')", Date.Today)
         Next
         export.FormatFileName("CCIS3.0_11024", "ob")
         Assert.Equal("ob" & today & "id311024.99", export.sFileName)
