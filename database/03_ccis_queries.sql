@@ -55,8 +55,10 @@ GO
 INSERT INTO dbo.tblQuery (QueryKey, QueryType, Description, QueryText) VALUES ('CCIS3.0_11003', 'Export', 'CCIS 3.0 Court Events Detail File',
 'SELECT ''03'' AS RecordType, '''' AS UpdateType, cs.SettingValue AS CountyCode, dbo.fnCCISGetApplicationSystemID(ct.CourtType) AS ApplicationSystemID, c.UniformCaseNumber,
  dbo.fnCCISReformatDate(e.StartDateTime) AS CourtAppearanceDate, dbo.fnGetDisplayNameByPartyID(c.JudgeID) AS JudgeName,
- ISNULL(cet.EventTypeDescription, et.EventTypeDescription) AS DocketType, '''' AS CourtAppearanceTime,
- e.Location AS CourtLocation, e.CourtRoom, '''' AS PlaintiffAttorneyName, '''' AS DefendantAttorneyName, c.Division,
+ ISNULL(cet.EventTypeDescription, et.EventTypeDescription) AS DocketType, CONVERT(varchar(5), e.StartDateTime, 108) AS CourtAppearanceTime,
+ e.Location AS CourtLocation, e.CourtRoom,
+ (select MIN(pn.LastName) from tblCaseParty att inner join tblCaseParty cl on cl.CasePartyID = att.ParentCasePartyID inner join tblPartyName pn on pn.PartyID = att.PartyID where att.CaseID = c.CaseID and cl.CasePartyType = ''PLT'') AS PlaintiffAttorneyName,
+ (select MIN(pn.LastName) from tblCaseParty att inner join tblCaseParty cl on cl.CasePartyID = att.ParentCasePartyID inner join tblPartyName pn on pn.PartyID = att.PartyID where att.CaseID = c.CaseID and cl.CasePartyType = ''DEF'') AS DefendantAttorneyName, c.Division,
  ce.EventResult AS CourtResultCCISCode
 FROM tblCaseEvent ce
  INNER JOIN tblCase c ON c.CaseID = ce.CaseID

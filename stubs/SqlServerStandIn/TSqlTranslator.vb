@@ -275,9 +275,11 @@ Public Class TSqlTranslator
                     o.AddRange(s.GetRange(args(0).Item1 + 1, args(0).Item2 - args(0).Item1 - 1)) : o.Add(New Tok(")", "o"c, False))
                 Else
                     Dim style = s(args(2).Item1).Text
-                    If style <> "101" AndAlso style <> "112" Then Throw New Exception("CONVERT style " & style & " is not supported.")
-                    o.AddRange(Gen("tsql_convert(", name.Space)) : o.AddRange(arg(1))
-                    o.AddRange(Gen(", " & style & ")", False))
+                    If style <> "101" AndAlso style <> "112" AndAlso style <> "108" Then Throw New Exception("CONVERT style " & style & " is not supported.")
+                    ' The text is cut to the length of the target type, as varchar(5) keeps hh:mm of style 108.
+                    Dim length = Regex.Match(String.Concat(s.GetRange(args(0).Item1, args(0).Item2 - args(0).Item1).Select(Function(t) t.Text)), "\((\d+)\)").Groups(1).Value
+                    o.AddRange(Gen("substr(tsql_convert(", name.Space)) : o.AddRange(arg(1))
+                    o.AddRange(Gen(", " & style & "), 1, " & If(length = "", "8000", length) & ")", False))
                 End If
             Case "DATEADD"
                 If Array.IndexOf({"D", "DD", "DAY"}, s(args(0).Item1).U) < 0 Then Throw New Exception("DATEADD supports only the day datepart.")
@@ -496,7 +498,7 @@ Public Class TSqlTranslator
     Public Shared Sub Register(ByVal connection As SqliteConnection)
         connection.CreateCollation("SQLCI", Function(x As String, y As String) String.Compare(x.TrimEnd(" "c), y.TrimEnd(" "c), StringComparison.OrdinalIgnoreCase))
         connection.CreateFunction(Of Object, Long, Object)("tsql_convert",
-            Function(x, style) If(x Is Nothing, Nothing, CObj(ToDate(x).ToString(If(style = 112, "yyyyMMdd", "MM/dd/yyyy"), CultureInfo.InvariantCulture))), True)
+            Function(x, style) If(x Is Nothing, Nothing, CObj(ToDate(x).ToString(If(style = 112, "yyyyMMdd", If(style = 108, "HH:mm:ss", "MM/dd/yyyy")), CultureInfo.InvariantCulture))), True)
         connection.CreateFunction(Of Object, Object, Object)("tsql_adddays",
             Function(x, n) If(x Is Nothing OrElse n Is Nothing, Nothing, CObj(DateText(ToDate(x).AddDays(Convert.ToDouble(n, CultureInfo.InvariantCulture))))), True)
         connection.CreateFunction(Of Object, String, String, Object)("xml_value",
