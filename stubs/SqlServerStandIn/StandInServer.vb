@@ -205,15 +205,10 @@ Public Class StandInServer
                 Case "int", "integer"
                     column.Kind = If(values.All(Function(v) FitsInt32(v)), ColumnKind.Int32, ColumnKind.Int64)
                 Case "smallint" : column.Kind = ColumnKind.Int16
-                Case "tinyint" : column.Kind = ColumnKind.Byte
                 Case "bigint" : column.Kind = ColumnKind.Int64
                 Case "bit" : column.Kind = ColumnKind.Bit
-                Case "datetime", "date", "smalldatetime", "datetime2" : column.Kind = ColumnKind.DateTime
-                Case "float", "real", "double", "double precision" : column.Kind = ColumnKind.Float
+                Case "datetime" : column.Kind = ColumnKind.DateTime
                 Case "money" : column.SetDecimal(19, 4)
-                Case "smallmoney" : column.SetDecimal(10, 4)
-                Case "decimal", "numeric"
-                    column.SetDecimal(If(m.Groups(3).Success, CInt(m.Groups(3).Value), 18), If(m.Groups(5).Success, CInt(m.Groups(5).Value), 0))
             End Select
         ElseIf values.Count > 0 Then
             If values.All(Function(v) TypeOf v Is Long) Then
@@ -245,14 +240,12 @@ Public Class StandInServer
 End Class
 
 Friend Enum ColumnKind
-    [Byte]
     Int16
     Int32
     Int64
     Bit
     DateTime
     [Decimal]
-    Float
     NVarChar
 End Enum
 

@@ -63,17 +63,13 @@ Public Class TSqlTranslator
         For Each st In SplitStatements(t)
             Dim first = st(0).U
             Dim o As List(Of Tok)
-            If first = "SET" Then Continue For  ' SET NOCOUNT ON and the like
             If first = "CREATE" AndAlso st.Count > 1 AndAlso st(1).U = "TABLE" Then
                 o = CreateTable(st)
-            ElseIf first = "CREATE" AndAlso st.Any(Function(k) k.U = "INDEX") Then
-                o = CreateIndex(st)
             ElseIf first = "TRUNCATE" AndAlso st.Count > 2 Then
                 o = Tokenize("DELETE FROM") : o.AddRange(st.Skip(2))
             Else
                 o = Xl(st, 0, st.Count)
                 If first = "DELETE" AndAlso o.Count > 1 AndAlso o(1).U <> "FROM" Then o.Insert(1, New Tok("FROM", "w"c, True))
-                If first = "INSERT" AndAlso o.Count > 1 AndAlso o(1).U <> "INTO" Then o.Insert(1, New Tok("INTO", "w"c, True))
             End If
             Dim kind = o(0).U
             If Array.IndexOf({"SELECT", "INSERT", "UPDATE", "DELETE"}, kind) < 0 OrElse first = "TRUNCATE" Then kind = "OTHER"
@@ -94,8 +90,7 @@ Public Class TSqlTranslator
             End If
             If depth = 0 AndAlso cur.Count > 0 AndAlso Array.IndexOf(StatementStarts, k.U) >= 0 Then
                 Dim prev = cur(cur.Count - 1).U
-                Dim continues = Array.IndexOf({"UNION", "ALL", "EXCEPT", "INTERSECT", "ON", "AS"}, prev) >= 0 OrElse
-                    (k.U = "SELECT" AndAlso cur(0).U = "INSERT" AndAlso Not cur.Any(Function(x) x.U = "VALUES"))
+                Dim continues = Array.IndexOf({"UNION", "ALL", "ON", "AS"}, prev) >= 0
                 If Not continues Then all.Add(cur) : cur = New List(Of Tok)
             End If
             cur.Add(k)
@@ -154,15 +149,11 @@ Public Class TSqlTranslator
     Private Function CreateTable(st As List(Of Tok)) As List(Of Tok)
         Dim open = st.FindIndex(Function(k) k.Text = "(")
         Dim items = SplitTop(st, open + 1, Close(st, open))
-        Dim hasIdentity = items.Any(Function(r) st.GetRange(r.Item1, r.Item2 - r.Item1).Any(Function(k) k.U = "IDENTITY"))
         Dim o = st.GetRange(0, open + 1)
         For Each r In items
-            Dim it = st.GetRange(r.Item1, r.Item2 - r.Item1).Where(Function(k) k.U <> "CLUSTERED" AndAlso k.U <> "NONCLUSTERED").ToList()
+            Dim it = st.GetRange(r.Item1, r.Item2 - r.Item1)
             Dim col As New List(Of Tok)
-            If Array.IndexOf({"CONSTRAINT", "PRIMARY", "UNIQUE", "FOREIGN", "CHECK"}, it(0).U) >= 0 Then
-                If hasIdentity AndAlso it.Any(Function(k) k.U = "PRIMARY") Then Continue For
-                col = it
-            ElseIf it.Any(Function(k) k.U = "IDENTITY") Then
+            If it.Any(Function(k) k.U = "IDENTITY") Then
                 col.Add(it(0)) : col.AddRange(Tokenize(" INTEGER PRIMARY KEY AUTOINCREMENT"))
             Else
                 col.Add(it(0))
@@ -175,16 +166,10 @@ Public Class TSqlTranslator
                 End If
                 If Array.IndexOf(CharTypes, it(1).U) >= 0 Then col.AddRange(Tokenize(" COLLATE SQLCI"))
                 While p < it.Count
-                    If it(p).U = "COLLATE" Then
-                        p += 2
-                    ElseIf it(p).U = "DEFAULT" Then
+                    If it(p).U = "DEFAULT" Then
                         Dim q = p + 1
                         If it(q).Text = "(" Then
                             q = Close(it, q) + 1
-                        ElseIf q + 1 < it.Count AndAlso it(q + 1).Text = "(" Then
-                            q = Close(it, q + 1) + 1
-                        ElseIf it(q).Text = "-" OrElse it(q).Text = "+" Then
-                            q += 2
                         Else
                             q += 1
                         End If
@@ -201,12 +186,6 @@ Public Class TSqlTranslator
         Next
         o.Add(New Tok(")", "o"c, False))
         Return o
-    End Function
-
-    ' CREATE [UNIQUE] [NON]CLUSTERED INDEX ix ON t (cols) [WITH (...)] [ON filegroup]: keeps up to the column list.
-    Private Shared Function CreateIndex(st As List(Of Tok)) As List(Of Tok)
-        Dim o = st.Where(Function(k) k.U <> "CLUSTERED" AndAlso k.U <> "NONCLUSTERED").ToList()
-        Return o.GetRange(0, Close(o, o.FindIndex(Function(k) k.Text = "(")) + 1)
     End Function
 
     ' ---------------------------------------------------------------- expressions and selects
@@ -269,18 +248,12 @@ Public Class TSqlTranslator
             Case "SCOPE_IDENTITY"
                 o.AddRange(Gen("last_insert_rowid()", name.Space))
             Case "CONVERT"
-                If args.Count = 2 Then
-                    o.AddRange(Gen("CAST(", name.Space)) : o.AddRange(arg(1)) : o.Add(New Tok("AS", "w"c, True))
-                    o.Add(New Tok(s(args(0).Item1).Text, "w"c, True))
-                    o.AddRange(s.GetRange(args(0).Item1 + 1, args(0).Item2 - args(0).Item1 - 1)) : o.Add(New Tok(")", "o"c, False))
-                Else
-                    Dim style = s(args(2).Item1).Text
-                    If style <> "101" AndAlso style <> "112" AndAlso style <> "108" Then Throw New Exception("CONVERT style " & style & " is not supported.")
-                    ' The text is cut to the length of the target type, as varchar(5) keeps hh:mm of style 108.
-                    Dim length = Regex.Match(String.Concat(s.GetRange(args(0).Item1, args(0).Item2 - args(0).Item1).Select(Function(t) t.Text)), "\((\d+)\)").Groups(1).Value
-                    o.AddRange(Gen("substr(tsql_convert(", name.Space)) : o.AddRange(arg(1))
-                    o.AddRange(Gen(", " & style & "), 1, " & If(length = "", "8000", length) & ")", False))
-                End If
+                Dim style = s(args(2).Item1).Text
+                If style <> "101" AndAlso style <> "112" AndAlso style <> "108" Then Throw New Exception("CONVERT style " & style & " is not supported.")
+                ' The text is cut to the length of the target type, as varchar(5) keeps hh:mm of style 108.
+                Dim length = Regex.Match(String.Concat(s.GetRange(args(0).Item1, args(0).Item2 - args(0).Item1).Select(Function(t) t.Text)), "\((\d+)\)").Groups(1).Value
+                o.AddRange(Gen("substr(tsql_convert(", name.Space)) : o.AddRange(arg(1))
+                o.AddRange(Gen(", " & style & "), 1, " & If(length = "", "8000", length) & ")", False))
             Case "DATEADD"
                 If Array.IndexOf({"D", "DD", "DAY"}, s(args(0).Item1).U) < 0 Then Throw New Exception("DATEADD supports only the day datepart.")
                 o.AddRange(Gen("tsql_adddays(", name.Space)) : o.AddRange(arg(2))
@@ -319,7 +292,7 @@ Public Class TSqlTranslator
         Dim type = Unquote(s(args(1).Item1).Text).ToUpperInvariant()
         Dim baseType = Regex.Replace(type, "\s*\(.*$", "")
         Dim isChar = Array.IndexOf(CharTypes, baseType) >= 0
-        If Not isChar AndAlso Array.IndexOf({"INT", "BIGINT", "SMALLINT", "TINYINT", "DATETIME"}, baseType) < 0 Then Throw New Exception("Unsupported xml value type " & type & ".")
+        If Not isChar AndAlso Array.IndexOf({"INT", "DATETIME"}, baseType) < 0 Then Throw New Exception("Unsupported xml value type " & type & ".")
         o.AddRange(Gen(If(isChar, "(xml_value(", "xml_value("), space)) : o.AddRange(receiver)
         o.AddRange(Gen(", '" & path.Groups(1).Value & "', '" & baseType & "')" & If(isChar, " COLLATE SQLCI)", ""), False))
         Return o
@@ -327,7 +300,7 @@ Public Class TSqlTranslator
 
     ' Per SELECT of a translated unit: TOP n -> LIMIT n, "alias = expr" items -> "expr AS alias".
     Private Shared Function SelectScope(o As List(Of Tok)) As List(Of Tok)
-        Dim branches = SplitTop(o, 0, o.Count, Function(k) k.U = "UNION" OrElse k.U = "EXCEPT" OrElse k.U = "INTERSECT")
+        Dim branches = SplitTop(o, 0, o.Count, Function(k) k.U = "UNION")
         Dim result As New List(Of Tok)
         For bi = 0 To branches.Count - 1
             Dim bs = branches(bi).Item1, be = branches(bi).Item2
@@ -370,25 +343,8 @@ Public Class TSqlTranslator
                     br.AddRange(o.GetRange(r.Item1, r.Item2 - r.Item1))
                 End If
             Next
-            ' In a compound select the last branch's ORDER BY belongs to the whole compound.
-            Dim tailEnd = be
-            If limit IsNot Nothing AndAlso branches.Count > 1 AndAlso bi = branches.Count - 1 Then
-                depth = 0
-                For j = listEnd To be - 1
-                    If o(j).Text = "(" Then depth += 1
-                    If o(j).Text = ")" Then depth -= 1
-                    If depth = 0 AndAlso o(j).U = "ORDER" Then tailEnd = j : Exit For
-                Next
-            End If
-            br.AddRange(o.GetRange(listEnd, tailEnd - listEnd))
-            If limit IsNot Nothing Then
-                br.Add(New Tok("LIMIT", "w"c, True)) : br.AddRange(limit)
-                If branches.Count > 1 Then
-                    br.Insert(0, New Tok("(", "o"c, False)) : br.InsertRange(0, Gen("SELECT * FROM", True))
-                    br.Add(New Tok(")", "o"c, False))
-                End If
-            End If
-            br.AddRange(o.GetRange(tailEnd, be - tailEnd))
+            br.AddRange(o.GetRange(listEnd, be - listEnd))
+            If limit IsNot Nothing Then br.Add(New Tok("LIMIT", "w"c, True)) : br.AddRange(limit)
             result.AddRange(br)
         Next
         Return result
@@ -406,13 +362,9 @@ Public Class TSqlTranslator
             ElseIf c = "-"c AndAlso c2 = "-"c Then
                 i = sql.IndexOf(ControlChars.Lf, i) : If i < 0 Then i = n
                 sp = True : Continue While
-            ElseIf c = "/"c AndAlso c2 = "*"c Then
-                i = sql.IndexOf("*/", i + 2, StringComparison.Ordinal) : i = If(i < 0, n, i + 2)
-                sp = True : Continue While
             End If
             Dim start = i, kind = "o"c
-            If c = "'"c OrElse ((c = "N"c OrElse c = "n"c) AndAlso c2 = "'"c) Then
-                If c <> "'"c Then i += 1 : start = i
+            If c = "'"c Then
                 i += 1
                 Do
                     Dim q = sql.IndexOf("'"c, i)
@@ -421,8 +373,8 @@ Public Class TSqlTranslator
                     If i < n AndAlso sql(i) = "'"c Then i += 1 Else Exit Do
                 Loop
                 kind = "s"c
-            ElseIf c = "["c OrElse c = """"c Then
-                Dim q = sql.IndexOf(If(c = "["c, "]"c, """"c), i + 1)
+            ElseIf c = "["c Then
+                Dim q = sql.IndexOf("]"c, i + 1)
                 If q < 0 Then Throw New Exception("Unterminated quoted identifier.")
                 i = q + 1 : kind = "w"c
             ElseIf Char.IsDigit(c) OrElse (c = "."c AndAlso Char.IsDigit(c2)) Then
@@ -430,8 +382,8 @@ Public Class TSqlTranslator
                     i += 1
                 End While
                 kind = "n"c
-            ElseIf Char.IsLetter(c) OrElse c = "_"c OrElse c = "@"c OrElse c = "#"c Then
-                While i < n AndAlso (Char.IsLetterOrDigit(sql(i)) OrElse "_@#$".IndexOf(sql(i)) >= 0)
+            ElseIf Char.IsLetter(c) OrElse c = "_"c OrElse c = "@"c Then
+                While i < n AndAlso (Char.IsLetterOrDigit(sql(i)) OrElse "_@$".IndexOf(sql(i)) >= 0)
                     i += 1
                 End While
                 kind = If(c = "@"c AndAlso c2 <> "@"c, "p"c, "w"c)
@@ -506,7 +458,7 @@ Public Class TSqlTranslator
                 Dim v = XmlElementText(x, name)
                 If v Is Nothing Then Return Nothing
                 Select Case type
-                    Case "INT", "BIGINT", "SMALLINT", "TINYINT" : Return If(v.Trim() = "", 0L, Long.Parse(v.Trim(), CultureInfo.InvariantCulture))
+                    Case "INT" : Return If(v.Trim() = "", 0L, Long.Parse(v.Trim(), CultureInfo.InvariantCulture))
                     Case "DATETIME" : Return DateText(ToDate(v))
                     Case Else : Return v
                 End Select

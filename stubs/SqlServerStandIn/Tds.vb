@@ -48,10 +48,6 @@ Friend Class TdsConnection
                             reply = w.ToArray()
                         End Try
                         Send(If(reply, _server.Execute(sql, parameters)))
-                    Case 6
-                        Dim w As New TokenWriter()
-                        w.Done(TokenWriter.DoneAttention, 0, 0)
-                        Send(w.ToArray())
                     Case Else
                         Dim w As New TokenWriter()
                         w.ErrorToken("Unsupported TDS packet type " & type & ".")
@@ -155,13 +151,8 @@ Friend Class TdsConnection
         Dim r As New BinaryReader(New MemoryStream(message), Encoding.Unicode)
         r.BaseStream.Position = AllHeadersLength(message)
         Dim nameLength = r.ReadUInt16()
-        If nameLength = &HFFFF Then
-            Dim procId = r.ReadUInt16()
-            If procId <> 10 Then Throw New NotSupportedException("Only sp_executesql is supported (procedure id " & procId & ").")
-        Else
-            Dim procName = Encoding.Unicode.GetString(r.ReadBytes(nameLength * 2))
-            If Not procName.EndsWith("sp_executesql", StringComparison.OrdinalIgnoreCase) Then Throw New NotSupportedException("Only sp_executesql is supported, not " & procName & ".")
-        End If
+        Dim procId = r.ReadUInt16()
+        If nameLength <> &HFFFF OrElse procId <> 10 Then Throw New NotSupportedException("Only sp_executesql is supported (procedure id " & procId & ").")
         r.ReadUInt16() ' option flags
         parameters = New List(Of KeyValuePair(Of String, Object))
         Dim index = 0
@@ -183,16 +174,7 @@ Friend Class TdsConnection
     Private Shared Function ReadValue(r As BinaryReader) As Object
         Dim type = r.ReadByte()
         Select Case type
-            Case &H30 : Return CLng(r.ReadByte())           ' INT1
-            Case &H34 : Return CLng(r.ReadInt16())          ' INT2
-            Case &H38 : Return CLng(r.ReadInt32())          ' INT4
-            Case &H7F : Return r.ReadInt64()                ' INT8
-            Case &H32 : Return If(r.ReadByte() <> 0, 1L, 0L) ' BIT
-            Case &H3E : Return r.ReadDouble()               ' FLT8
-            Case &H3B : Return CDbl(r.ReadSingle())         ' FLT4
-            Case &H3D : Return FormatDate(ReadDateTime(r, 8)) ' DATETIME
-            Case &H3A : Return FormatDate(ReadDateTime(r, 4)) ' SMALLDATETIME
-            Case &H26, &H68, &H6D, &H6F, &H6E             ' INTN, BITN, FLTN, DATETIMN, MONEYN
+            Case &H26, &H6F                                   ' INTN, DATETIMN
                 r.ReadByte()
                 Dim length = r.ReadByte()
                 If length = 0 Then Return DBNull.Value
@@ -204,27 +186,9 @@ Friend Class TdsConnection
                             Case 4 : Return CLng(r.ReadInt32())
                             Case Else : Return r.ReadInt64()
                         End Select
-                    Case &H68 : Return If(r.ReadByte() <> 0, 1L, 0L)
-                    Case &H6D : Return If(length = 4, CDbl(r.ReadSingle()), r.ReadDouble())
-                    Case &H6E
-                        If length = 4 Then Return r.ReadInt32() / 10000.0
-                        Dim high = CLng(r.ReadInt32()), low = CLng(r.ReadUInt32())
-                        Return CDbl(CDec((high << 32) Or low) / 10000D)
                     Case Else : Return FormatDate(ReadDateTime(r, length))
                 End Select
-            Case &H6A, &H6C                                   ' DECIMALN, NUMERICN
-                r.ReadByte()
-                r.ReadByte()
-                Dim scale = r.ReadByte()
-                Dim length = r.ReadByte()
-                If length = 0 Then Return DBNull.Value
-                Dim positive = r.ReadByte() = 1
-                Dim bytes(15) As Byte
-                r.Read(bytes, 0, length - 1)
-                If BitConverter.ToInt32(bytes, 12) <> 0 Then Throw New OverflowException("Decimal parameter too large.")
-                Dim value As New Decimal(BitConverter.ToInt32(bytes, 0), BitConverter.ToInt32(bytes, 4), BitConverter.ToInt32(bytes, 8), Not positive, scale)
-                Return CDbl(value)
-            Case &HE7, &HA7, &HEF, &HAF                       ' NVARCHAR, VARCHAR, NCHAR, CHAR
+            Case &HE7, &HA7                                   ' NVARCHAR, VARCHAR
                 Dim maxLength = r.ReadUInt16()
                 Dim collation = r.ReadBytes(5)
                 Dim data As Byte()
@@ -235,16 +199,14 @@ Friend Class TdsConnection
                     data = If(length = &HFFFF, Nothing, r.ReadBytes(length))
                 End If
                 If data Is Nothing Then Return DBNull.Value
-                If type = &HE7 OrElse type = &HEF Then Return Encoding.Unicode.GetString(data)
+                If type = &HE7 Then Return Encoding.Unicode.GetString(data)
                 Return Encoding.GetEncoding(1252).GetString(data)
-            Case &H63, &H23                                   ' NTEXT, TEXT (statements over 4000 characters)
+            Case &H63                                         ' NTEXT (statements over 4000 characters)
                 r.ReadInt32()
                 r.ReadBytes(5)
                 Dim length = r.ReadInt32()
                 If length = -1 Then Return DBNull.Value
-                Dim data = r.ReadBytes(length)
-                If type = &H63 Then Return Encoding.Unicode.GetString(data)
-                Return Encoding.GetEncoding(1252).GetString(data)
+                Return Encoding.Unicode.GetString(r.ReadBytes(length))
             Case Else
                 Throw New NotSupportedException("Unsupported parameter type 0x" & type.ToString("X2") & ".")
         End Select
@@ -276,7 +238,7 @@ End Class
 
 ''' <summary>Builds a reply token stream.</summary>
 Friend Class TokenWriter
-    Public Const DoneMore As Integer = &H1, DoneError As Integer = &H2, DoneCount As Integer = &H10, DoneAttention As Integer = &H20
+    Public Const DoneMore As Integer = &H1, DoneError As Integer = &H2, DoneCount As Integer = &H10
     Private Shared ReadOnly Collation As Byte() = {&H9, &H4, &HD0, &H0, &H34}
     Private Shared ReadOnly SqlEpoch As New DateTime(1900, 1, 1)
     Private Shared ReadOnly DateFormats As String() = {
@@ -343,13 +305,11 @@ Friend Class TokenWriter
             _w.Write(0)           ' user type
             _w.Write(CUShort(1))  ' flags: nullable
             Select Case c.Kind
-                Case ColumnKind.Byte : _w.Write(New Byte() {&H26, 1})
                 Case ColumnKind.Int16 : _w.Write(New Byte() {&H26, 2})
                 Case ColumnKind.Int32 : _w.Write(New Byte() {&H26, 4})
                 Case ColumnKind.Int64 : _w.Write(New Byte() {&H26, 8})
                 Case ColumnKind.Bit : _w.Write(New Byte() {&H68, 1})
                 Case ColumnKind.DateTime : _w.Write(New Byte() {&H6F, 8})
-                Case ColumnKind.Float : _w.Write(New Byte() {&H6D, 8})
                 Case ColumnKind.Decimal : _w.Write(New Byte() {&H6A, 17, c.Precision, c.Scale})
                 Case Else
                     _w.Write(CByte(&HE7))
@@ -374,11 +334,10 @@ Friend Class TokenWriter
     Private Sub WriteValue(c As ColumnInfo, value As Object)
         Dim isNull = value Is Nothing OrElse TypeOf value Is DBNull
         Select Case c.Kind
-            Case ColumnKind.Byte, ColumnKind.Int16, ColumnKind.Int32, ColumnKind.Int64
+            Case ColumnKind.Int16, ColumnKind.Int32, ColumnKind.Int64
                 If isNull Then _w.Write(CByte(0)) : Return
                 Dim n = ToInt64(value)
                 Select Case c.Kind
-                    Case ColumnKind.Byte : _w.Write(CByte(1)) : _w.Write(CByte(n))
                     Case ColumnKind.Int16 : _w.Write(CByte(2)) : _w.Write(CShort(n))
                     Case ColumnKind.Int32 : _w.Write(CByte(4)) : _w.Write(CInt(n))
                     Case Else : _w.Write(CByte(8)) : _w.Write(n)
@@ -387,10 +346,6 @@ Friend Class TokenWriter
                 If isNull Then _w.Write(CByte(0)) : Return
                 _w.Write(CByte(1))
                 _w.Write(If(ToBoolean(value), CByte(1), CByte(0)))
-            Case ColumnKind.Float
-                If isNull Then _w.Write(CByte(0)) : Return
-                _w.Write(CByte(8))
-                _w.Write(Convert.ToDouble(value, CultureInfo.InvariantCulture))
             Case ColumnKind.DateTime
                 Dim d As DateTime
                 If isNull OrElse Not TryToDateTime(value, d) Then _w.Write(CByte(0)) : Return
