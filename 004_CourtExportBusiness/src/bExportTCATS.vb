@@ -22,10 +22,14 @@ Public Class bExportTCATS
     End Sub
 
     ''' <summary>
-    ''' Clears the report data rows of the latest run of this export type.
+    ''' Clears the report data rows of the latest TCATS run. Runs are stored under the prefix that
+    ''' GetExportReports sets, so the delete uses it; the court type is kept for ExportData.
     ''' </summary>
     Public Sub ResetTCATS()
+        Dim sExportType As String = msExportType
+        GetExportReports(New ArrayList)
         ClearExportReportTables()
+        msExportType = sExportType
     End Sub
 
     Public Function ExportData() As Boolean

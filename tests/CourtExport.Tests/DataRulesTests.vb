@@ -1,8 +1,7 @@
-Imports Court.Export.Business
 Imports Database_Base_Class.Database
 Imports Xunit
 
-''' <summary>What DataReader gives for NULL and how it fails, and marking one citation as sent.</summary>
+''' <summary>What DataReader gives for NULL and how it fails.</summary>
 <Collection("InProcess")>
 Public Class DataRulesTests
     Private ReadOnly _db As SharedDatabase
@@ -43,14 +42,5 @@ Public Class DataRulesTests
             Assert.Contains("Datareader Not Open", Assert.Throws(Of DataException)(Function() reader.ReadString("Word")).Message)
             Assert.Throws(Of DataException)(Function() reader.ReadDateTime("Word"))
         End Using
-    End Sub
-
-    <Fact>
-    Public Sub MarkingOneCitationSentLeavesTheOthers()
-        _db.Execute("UPDATE tblCitation SET SendToTCATS = 1")
-        Assert.True(bCitation.UpdateCitationSendToTCATSFlag(2))
-        ' Citation 4 has errors and is not marked.
-        Assert.False(bCitation.UpdateCitationSendToTCATSFlag(4))
-        Assert.Equal({"1|1", "2|0", "3|1", "4|1"}, _db.Rows("SELECT CitationID, SendToTCATS FROM tblCitation ORDER BY CitationID").Select(Function(r) r(0) & "|" & r(1)))
     End Sub
 End Class

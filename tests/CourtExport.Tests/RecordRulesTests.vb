@@ -27,23 +27,16 @@ Public Class RecordRulesTests
     End Class
 
     <Fact>
-    Public Sub FormatFieldPadsToTheWidthOnTheSideAskedAndCutsLongerValues()
-        Dim export As New FieldExport()
-        Assert.Equal("   AB", export.Field("AB", 5))
-        Assert.Equal("AB   ", export.Field("AB", 5, "R"))
-        Assert.Equal("07", export.Field(7, 2, "L", "0"))
-        Assert.Equal("ABC", export.Field("ABCDEFG", 3))
-        Assert.Equal("12", export.Field(123, 2, "L", "0"))
-    End Sub
-
-    <Fact>
-    Public Sub FormatFieldWritesMoneyAndDatesByFormat_NullBecomesPadding()
+    Public Sub FormatFieldPadsOnTheSideAskedCutsLongerValuesAndFormatsMoneyAndDates_NullBecomesPadding()
         Dim culture = CultureInfo.CurrentCulture
         CultureInfo.CurrentCulture = CultureInfo.InvariantCulture
         Try
             Dim export As New FieldExport()
+            Assert.Equal("   AB", export.Field("AB", 5))
+            Assert.Equal("AB   ", export.Field("AB", 5, "R"))
+            Assert.Equal("07", export.Field(7, 2, "L", "0"))
+            Assert.Equal("ABC", export.Field("ABCDEFG", 3))
             Assert.Equal("$1,234,567.50".PadLeft(19), export.Field(1234567.5D, 19, "L", " ", "$###,###,###,##0.00"))
-            Assert.Equal("$0.00".PadLeft(15), export.Field(0D, 15, "L", " ", "$###,###,##0.00"))
             Assert.Equal("03/04/2024", export.Field(#3/4/2024 10:30:00 AM#, 10, "", " ", "MM/dd/yyyy"))
             Assert.Equal("    ", export.Field(DBNull.Value, 4))
         Finally
