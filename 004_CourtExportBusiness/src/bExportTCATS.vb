@@ -11,6 +11,8 @@ Public Class bExportTCATS
     Inherits bExportTCATSBase
 
     Private Const TCATSFileVersion As String = "6.0"
+    ' GetExportReports overwrites msExportType, so the court type is kept from the constructor.
+    Private ReadOnly mbTraffic As Boolean
 
     Public Event ErrorMessage(ByVal errorMessage As String, ByVal textMessage As String)
     Public Event ProgressInit(ByVal value As Integer, ByVal minValue As Integer, ByVal maxValue As Integer)
@@ -19,24 +21,21 @@ Public Class bExportTCATS
 
     Public Sub New(ByVal psExportType As String, ByVal psFilePath As String, ByVal psExportParams As String, ByVal pbAutoDocketTCATS As Boolean, ByVal pbSendD6Clearance As Boolean, ByVal pbSendFOSClearance As Boolean)
         MyBase.New(psExportType, psFilePath, psExportParams, pbAutoDocketTCATS, pbSendD6Clearance, pbSendFOSClearance)
+        mbTraffic = (msExportType = "TCATSTR")
     End Sub
 
     ''' <summary>
     ''' Clears the report data rows of the latest TCATS run. Runs are stored under the prefix that
-    ''' GetExportReports sets, so the delete uses it; the court type is kept for ExportData.
+    ''' GetExportReports sets, so it is set first.
     ''' </summary>
     Public Sub ResetTCATS()
-        Dim sExportType As String = msExportType
         GetExportReports(New ArrayList)
         ClearExportReportTables()
-        msExportType = sExportType
     End Sub
 
     Public Function ExportData() As Boolean
         Dim aReports As New ArrayList
         Dim bOverallSucceeded As Boolean = True
-        ' GetExportReports overwrites msExportType, so the court type is decided first.
-        Dim bTraffic As Boolean = (msExportType = "TCATSTR")
 
         Try
             If Not GetExportReports(aReports) Then
@@ -58,7 +57,7 @@ Public Class bExportTCATS
                     RaiseEvent ErrorMessage("Unable to locate report " + sReportType, " Unable to Export!")
                 Else
                     RaiseEvent ProgressMessage("Loading " & sReportType & " Report Data...", "")
-                    StageReportData(sCode, sReportType, bTraffic)
+                    StageReportData(sCode, sReportType)
                     WriteReportFile(sCode, sReportType)
                 End If
             Next
@@ -88,8 +87,8 @@ Public Class bExportTCATS
     ''' Each row the report query returns for a pending ID is one record: its columns as text, in
     ''' order, then a line break. An ID already staged in this run is skipped.
     ''' </summary>
-    Private Sub StageReportData(ByVal sCode As String, ByVal sReportType As String, ByVal bTraffic As Boolean)
-        Dim tIDs As cTCATSIDs = LoadList(sCode, bTraffic)
+    Private Sub StageReportData(ByVal sCode As String, ByVal sReportType As String)
+        Dim tIDs As cTCATSIDs = LoadList(sCode, mbTraffic)
         RaiseEvent ProgressInit(0, 0, tIDs.Count)
 
         Using dExportReportData As New dExportReportData(ConfigurationManager.AppSettings("ConnectionString"))
