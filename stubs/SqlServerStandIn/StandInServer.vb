@@ -199,8 +199,7 @@ Public Class StandInServer
         Dim column As New ColumnInfo With {.Name = name, .Kind = ColumnKind.NVarChar}
         Dim values = rows.Select(Function(r) r(index)).Where(Function(v) v IsNot Nothing AndAlso Not TypeOf v Is DBNull).ToList()
         If Not String.IsNullOrWhiteSpace(declared) Then
-            Dim m = Regex.Match(declared.Trim().ToLowerInvariant(), "^([a-z0-9_ ]*?)\s*(\(\s*(\d+)\s*(,\s*(\d+)\s*)?\))?$")
-            Dim baseName = If(m.Success, m.Groups(1).Value, declared.Trim().ToLowerInvariant())
+            Dim baseName = Regex.Replace(declared.Trim().ToLowerInvariant(), "\s*\(.*\)$", "")
             Select Case baseName
                 Case "int", "integer"
                     column.Kind = If(values.All(Function(v) FitsInt32(v)), ColumnKind.Int32, ColumnKind.Int64)
