@@ -339,7 +339,7 @@ Public Class DataParameter
 
             'Set Parameter Information
             objPar.ParameterName = parameterName
-            objPar.DbType = DbType.Date
+            objPar.DbType = DbType.DateTime
             objPar.Direction = direction
 
             'Add Parameter To Command Parameter Collection
@@ -367,7 +367,7 @@ Public Class DataParameter
 
             'Set Parameter Information
             objPar.ParameterName = parameterName
-            objPar.DbType = DbType.Date
+            objPar.DbType = DbType.DateTime
             objPar.Direction = direction
 
             'Add Parameter To Command Parameter Collection

@@ -456,6 +456,7 @@ Public Class DataReader
                 If Not Me.m_reader.Item(columnName) Is DBNull.Value Then
                     Dim dateInt As Integer = Convert.ToInt32(Me.m_reader.Item(columnName), _
                                                              Globalization.CultureInfo.CurrentCulture)
+                    returnValue = New DateTime(dateInt \ 10000, (dateInt \ 100) Mod 100, dateInt Mod 100)
                 End If
 
             Else
@@ -523,7 +524,7 @@ Public Class DataReader
                 Case GetType(Decimal)
                     returnValue = 0
                     If Not Me.m_reader.Item(columnName) Is DBNull.Value Then
-                        returnValue = Convert.ToInt32(Me.m_reader.Item(columnName), _
+                        returnValue = Convert.ToDecimal(Me.m_reader.Item(columnName), _
                                             Globalization.CultureInfo.CurrentCulture)
                     End If
 
@@ -609,7 +610,7 @@ Public Class DataReader
                 Case GetType(Decimal)
                     returnValue = 0
                     If Not Me.m_reader.Item(columnIndex) Is DBNull.Value Then
-                        returnValue = Convert.ToInt32(Me.m_reader.Item(columnIndex), _
+                        returnValue = Convert.ToDecimal(Me.m_reader.Item(columnIndex), _
                                             Globalization.CultureInfo.CurrentCulture)
                     End If
 
