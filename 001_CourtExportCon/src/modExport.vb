@@ -30,7 +30,7 @@ Module modExport
     Private _skipAuditLoad As Boolean = False
     Private _restartExport As Boolean
     Private _county As String
-    Private _exportType As String
+    Private _exportType As String = String.Empty
     Private _exportParams As String
     Private _stringDateFrom As String
     Private _stringDateThru As String
@@ -353,6 +353,7 @@ Module modExport
             ' occurrence, so "Exports\CCIS" becomes "ExportsTest\CCIS".
             If _testDirectory Then mDefaultExportPathCCIS.SettingValue = mDefaultExportPathCCIS.SettingValue.Replace("Exports", "ExportsTest")
         Catch ex As Exception
+            Call LogExportHistory("Exception", ex.Message)
         End Try
     End Sub
 #End Region
@@ -398,8 +399,8 @@ Module modExport
                 Call GetArgValueTCATS(intArg, args)
             Next intArg
 
-            ' Check passed arguments validity
-            If (intArgLen <> 6) Or ((intArgLen = 7) AndAlso (Not _restartExport)) Then
+            ' Check passed arguments validity: six, or seven with -test or a restart
+            If ((intArgLen <> 6) And (intArgLen <> 7)) Or ((intArgLen = 7) AndAlso (Not _restartExport) AndAlso (Not _testDirectory)) Then
                 Call LogExportHistory("***", "Invalid Arguments Length=" + intArgLen.ToString())
                 Call LogExportHistory("===", "Unable to Run Export!")
                 validArguments = False
@@ -465,6 +466,7 @@ Module modExport
                 _autoDocketFlag = False
             End If
         Catch ex As Exception
+            Call LogExportHistory("Exception", ex.Message)
         End Try
     End Sub
 #End Region
@@ -501,7 +503,7 @@ Module modExport
         Try
             bExportHistory.AddExportHistory(county, logText)
         Catch ex As System.Exception
-            Call LogExportHistory("Exception", ex.Message)
+            Console.WriteLine(county + "|" + logText + "|" + ex.Message)
         End Try
 
     End Sub
