@@ -29,11 +29,13 @@ Public Class bConfig
             ' not a per-user file.
             Dim settings As System.Configuration.Configuration = System.Configuration.ConfigurationManager.OpenExeConfiguration _
             (System.Configuration.ConfigurationUserLevel.None)
+            settings.AppSettings.Settings.Remove(key)
             settings.AppSettings.Settings.Add(key, value)
             settings.Save(System.Configuration.ConfigurationSaveMode.Modified)
             ' Without this refresh, later AppSettings reads would return cached values and
             ' miss the saved key.
             System.Configuration.ConfigurationManager.RefreshSection("appSettings")
+            Return True
         Catch ex As Exception
             Throw
         End Try

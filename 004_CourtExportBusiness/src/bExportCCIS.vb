@@ -156,7 +156,7 @@ Public Class bExportCCIS
     Dim iReportRecordCount As Integer = 0
     Dim aReportTypes As New ArrayList
     Dim aReportCodes As New ArrayList
-    Dim bOverallSucceeded As Boolean = True
+    Dim bOverallSucceeded As Boolean = False
     Try
       'Get available and enabled Export Report types...
       If Not GetExportReportTypes(aReportTypes) Then
@@ -177,6 +177,7 @@ Public Class bExportCCIS
             'If the Audit Skip wasn't requested... then load the Audit data...
             If Not GetQuery(CCISLoadAuditQuery) Then
                 RaiseEvent ErrorMessage("Unable to locate LoadAuditCCIS3.0", "Exporting CCIS report data terminated!")
+                Return False
             End If
 
             If Not bSkipAuditLoad Then
@@ -245,6 +246,7 @@ Public Class bExportCCIS
 
                         If Not LoadExportReportList(sReportType, sReportCode) Then
                             RaiseEvent ErrorMessage("Unable to load export report data!", "Exporting CCIS report data terminated!")
+                            CloseLogFile()
                             Return False
                         End If
 
@@ -264,13 +266,13 @@ Public Class bExportCCIS
                                 FormatFileName(sReportType, sReportCode)
                                 OpenFile()
                                 For Each tCCIS As cCCIS In tCCISs
-                                    ' A record whose export throws is skipped without a message
-                                    ' but still counts in iReadTotal, and the file is closed
+                                    ' A record whose export throws is reported and skipped but
+                                    ' still counts in iReadTotal, and the file is closed
                                     ' normally with the other records.
                                     Try
                                         ExportReportData(sReportCode, sReportType, tCCIS)
                                     Catch ex As Exception
-                                        'Do nothing... master module will handle these errors
+                                        RaiseEvent ErrorMessage("Unable to export " & sReportType & " record " & tCCIS.RecordKey.Trim, ex.Message)
                                     End Try
                                     iReadTotal += 1
                                     ' Progress is raised every 1000 records read (1000, 2000,
@@ -309,14 +311,14 @@ Public Class bExportCCIS
         RaiseEvent ErrorMessage("Unable to set export report complete!", "Exporting CCIS report data terminated!")
         Return False
       End If
+      bOverallSucceeded = True
 
     Catch ex As Exception
       bOverallSucceeded = False
       RaiseEvent ErrorMessage(ex.Source, ex.Message & "|" & ex.StackTrace)
     Finally
-      ' bOverallSucceeded is cleared only by an exception. The Return False paths above reach this
-      ' block with it still True, so the caller receives "Finished Export of CCIS." after the
-      ' error message.
+      ' bOverallSucceeded is set only once the run is complete, so an exception or any Return
+      ' False above ends with "Errors Exporting CCIS.".
       If Not bOverallSucceeded Then
               RaiseEvent ErrorMessage("Errors Exporting CCIS.", "")
           Else
@@ -1260,7 +1262,7 @@ Public Class bExportCCIS
         oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'Sent. imposed date.
         oStr.Append(FormatField(pRow.Item(11), 10).Trim & "|") 'Sent. effective date.
         oStr.Append(FormatField(SentenceNumber, 2).Trim & "|") 'Confinement type.
-        oStr.Append(FormatField("N", 1).Trim & "|") '"Y" only if Prisoner program.  Else "N"
+        oStr.Append(FormatField(CCISSentenceCCISCode, 6).Trim & "|") 'Minimum confinement
         oStr.Append(FormatField(pRow.Item(12), 1).Trim & "|") 'Max confinement
         oStr.Append(FormatField(pRow.Item(47), 30).Trim & "|") 'Judge Name
         oStr.Append(FormatField(pRow.Item(49), 30).Trim & "|") 'Division

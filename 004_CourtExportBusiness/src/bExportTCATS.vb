@@ -35,7 +35,7 @@ Public Class bExportTCATS
 
     Public Function ExportData() As Boolean
         Dim aReports As New ArrayList
-        Dim bOverallSucceeded As Boolean = True
+        Dim bOverallSucceeded As Boolean = False
 
         Try
             If Not GetExportReports(aReports) Then
@@ -68,6 +68,7 @@ Public Class bExportTCATS
                 RaiseEvent ErrorMessage("Unable to set export report complete!", "Exporting TCATS report data terminated!")
                 Return False
             End If
+            bOverallSucceeded = True
 
         Catch ex As Exception
             bOverallSucceeded = False
