@@ -26,11 +26,11 @@ Public Class dTCATSCitation
 
     ''' <summary>
     ''' Returns citations for every court type except 'TR'. The mirror query below returns only
-    ''' 'TR'. A citation's row appears once for each tblCaseCharge row that names it, since this
-    ''' query has no DISTINCT. WITH (NOLOCK) also lets uncommitted rows through.
+    ''' 'TR'. DISTINCT returns a citation once however many tblCaseCharge rows name it. WITH
+    ''' (NOLOCK) also lets uncommitted rows through.
     ''' </summary>
     Private Const _loadCitationByDateRange As String = _
-        "SELECT ci.CitationID,ci.TCATSFlag,ci.TCATSLastID,ci.TCATSDisposition " & _
+        "SELECT DISTINCT ci.CitationID,ci.TCATSFlag,ci.TCATSLastID,ci.TCATSDisposition " & _
         "FROM tblCase c WITH (NOLOCK) " & _
         "INNER JOIN tblCaseCharge cc WITH (NOLOCK) ON c.CaseID=cc.CaseID " & _
         "INNER JOIN tblCitation ci WITH (NOLOCK) ON c.CaseID= ci.CaseID AND cc.CitationID= ci.CitationID " & _
@@ -39,7 +39,7 @@ Public Class dTCATSCitation
         "AND c.CourtTypeID<>(SELECT CourtTypeID FROM tblCourtType WHERE CourtType='TR') " & _
         "ORDER BY ci.CitationID;"
     Private Const _loadTRCitationByDateRange As String = _
-        "SELECT ci.CitationID,ci.TCATSFlag,ci.TCATSLastID,ci.TCATSDisposition " & _
+        "SELECT DISTINCT ci.CitationID,ci.TCATSFlag,ci.TCATSLastID,ci.TCATSDisposition " & _
         "FROM tblCase c WITH (NOLOCK) " & _
         "INNER JOIN tblCaseCharge cc WITH (NOLOCK) ON c.CaseID=cc.CaseID " & _
         "INNER JOIN tblCitation ci WITH (NOLOCK) ON c.CaseID= ci.CaseID AND cc.CitationID= ci.CitationID " & _
@@ -237,7 +237,7 @@ Public Class dTCATSDisposition
 #Region " Queries "
 
     Private Const _loadDispositionInterfaceData As String = _
-        "SELECT ci.CitationID,ci.TCATSFlag,ci.TCATSLastID,ci.TCATSDisposition " & _
+        "SELECT DISTINCT ci.CitationID,ci.TCATSFlag,ci.TCATSLastID,ci.TCATSDisposition " & _
         "FROM tblCase c WITH (NOLOCK) " & _
         "INNER JOIN tblCaseCharge cc WITH (NOLOCK) ON c.CaseID=cc.CaseID " & _
         "INNER JOIN tblCitation ci WITH (NOLOCK) ON c.CaseID= ci.CaseID AND cc.CitationID= ci.CitationID " & _
@@ -246,7 +246,7 @@ Public Class dTCATSDisposition
         "AND c.CourtTypeID<>(SELECT CourtTypeID FROM tblCourtType WHERE CourtType='TR') " & _
         "ORDER BY ci.CitationID;"
     Private Const _loadTRDispositionInterfaceData As String = _
-        "SELECT ci.CitationID,ci.TCATSFlag,ci.TCATSLastID,ci.TCATSDisposition " & _
+        "SELECT DISTINCT ci.CitationID,ci.TCATSFlag,ci.TCATSLastID,ci.TCATSDisposition " & _
         "FROM tblCase c WITH (NOLOCK) " & _
         "INNER JOIN tblCaseCharge cc WITH (NOLOCK) ON c.CaseID=cc.CaseID " & _
         "INNER JOIN tblCitation ci WITH (NOLOCK) ON c.CaseID= ci.CaseID AND cc.CitationID= ci.CitationID " & _
@@ -332,9 +332,8 @@ Public Class dUtil
             ' Style 101 renders the date as mm/dd/yyyy with no time. The result is therefore
             ' midnight of the server's current day.
             Using cmd As Database.DataCommand = NewSqlCommand("SELECT CONVERT(VARCHAR,GETDATE(),101) AS CurrentDate")
-                ' CDate parses that text with the client's current culture. A culture that expects
-                ' day-first order can misread it or fail on it.
-                Return CDate(cmd.ExecuteScalar())
+                ' The text is read as mm/dd/yyyy whatever the client's culture.
+                Return Date.ParseExact(cmd.ExecuteScalar(), "MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
             End Using
         Catch ex As Exception
             Throw
@@ -343,12 +342,12 @@ Public Class dUtil
 
     Public Function GetPreviousDate(ByVal previousDate As Date) As Date
         Try
-            ' ToShortDateString uses the client culture, and SQL Server reads the literal under
-            ' its own date format. Both must agree on field order, or the wrong day is shifted.
-            ' DATEADD handles month and year boundaries, so the first of a month yields the last
-            ' day of the month before.
-            Using cmd As Database.DataCommand = NewSqlCommand("SELECT CONVERT(VARCHAR,DATEADD(d,-1,'" & previousDate.ToShortDateString() & "'),101) AS CurrentDate")
-                Return CDate(cmd.ExecuteScalar())
+            ' The date goes as a parameter, so no culture decides its field order. DATEADD handles
+            ' month and year boundaries, so the first of a month yields the last day of the month
+            ' before.
+            Using cmd As Database.DataCommand = NewSqlCommand("SELECT CONVERT(VARCHAR,DATEADD(d,-1,@previousDate),101) AS CurrentDate")
+                cmd.NewParameter.DateTimeParameter("@previousDate", previousDate)
+                Return Date.ParseExact(cmd.ExecuteScalar(), "MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
             End Using
         Catch ex As Exception
             Throw

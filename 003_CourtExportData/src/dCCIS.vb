@@ -73,8 +73,8 @@ Public Class dCCIS
     ''' </summary>
     Private Const _getCaseWarrantSummonsCapiasCPACCRecordKey As String = "SELECT c.UniformCaseNumber,dbo.fnCCISGetExportType(ct.CourtType) AS FileCode,cc.InitialSequenceNumber FROM tblCaseProcessAction cp WITH (NOLOCK) INNER JOIN tblCaseProcessActionCaseCharge cpacc WITH (NOLOCK) ON cpacc.CaseProcessActionID = cp.CaseProcessActionID INNER JOIN tblCaseCharge cc WITH(NOLOCK) ON cc.CaseChargeID = cpacc.CaseChargeID INNER JOIN tblCase c WITH (NOLOCK) ON cp.CaseID = c.CaseID INNER JOIN tblCourtType ct WITH (NOLOCK) ON c.CourtTypeID = ct.CourtTypeID WHERE cp.CaseProcessActionID = @caseProcessActionID AND cpacc.CaseProcessActionCaseChargeID = @CaseProcessActionCaseChargeID"
     Private Const _getCaseSentenceRecordKey As String = "SELECT c.UniformCaseNumber,cc.CaseChargeID,dbo.fnCCISGetExportType(ct.CourtType) AS FileCode FROM tblCaseCharge cc WITH (NOLOCK) INNER JOIN tblCase c WITH (NOLOCK) ON cc.CaseID = c.CaseID INNER JOIN tblCourtType ct WITH (NOLOCK) ON c.CourtTypeID = ct.CourtTypeID WHERE cc.CaseChargeID = @caseChargeID"
-    Private Const _getCasePartyRecordKeyByParty As String = "SELECT c.UniformCaseNumber,cp.PartyID,cp.CasePartyType,dbo.fnCCISGetExportType(ct.CourtType) AS FileCode FROM tblCaseParty cp WITH (NOLOCK) INNER JOIN tblParty p WITH (NOLOCK) ON cp.PartyID = p.PartyID INNER JOIN tblPartyName pn WITH (NOLOCK) ON p.PartyID = pn.PartyID INNER JOIN tblCourtType ct WITH (NOLOCK) ON c.CourtTypeID = ct.CourtTypeID WHERE p.PartyID = @partyID AND cp.CasePartyType = 'DEF'"
-    Private Const _getPartyByPrimaryPartyType As String = "SELECT p.PartyID,p.PartyCode,p.PrimaryPartyType,p.PrimaryPartySubType FROM tblParty p WITH (NOLOCK) WHERE p.PartyID = @partyID AND p.PrimaryPartyType = @primaryPartyType"
+    Private Const _getCasePartyRecordKeyByParty As String = "SELECT c.UniformCaseNumber,cp.PartyID,cp.CasePartyType,dbo.fnCCISGetExportType(ct.CourtType) AS FileCode FROM tblCaseParty cp WITH (NOLOCK) INNER JOIN tblParty p WITH (NOLOCK) ON cp.PartyID = p.PartyID INNER JOIN tblPartyName pn WITH (NOLOCK) ON p.PartyID = pn.PartyID INNER JOIN tblCase c WITH (NOLOCK) ON cp.CaseID = c.CaseID INNER JOIN tblCourtType ct WITH (NOLOCK) ON c.CourtTypeID = ct.CourtTypeID WHERE p.PartyID = @partyID AND cp.CasePartyType = 'DEF'"
+    Private Const _getPartyByPrimaryPartyType As String = "SELECT c.UniformCaseNumber,p.PartyID,p.PartyCode,p.PrimaryPartyType,p.PrimaryPartySubType,dbo.fnCCISGetExportType(ct.CourtType) AS FileCode FROM tblParty p WITH (NOLOCK) INNER JOIN tblCaseParty cp WITH (NOLOCK) ON cp.PartyID = p.PartyID INNER JOIN tblCase c WITH (NOLOCK) ON cp.CaseID = c.CaseID INNER JOIN tblCourtType ct WITH (NOLOCK) ON c.CourtTypeID = ct.CourtTypeID WHERE p.PartyID = @partyID AND p.PrimaryPartyType = @primaryPartyType"
     Private Const _getPartyPrimaryPartySubType As String = "SELECT p.PartyID,p.PartyCode,p.PrimaryPartyType,p.PrimaryPartySubType FROM tblParty p WITH (NOLOCK) WHERE p.PartyID = @partyID"
     Private Const _getCaseCourtEvent As String = "SELECT dbo.fnCCISReformatDate(e.StartDateTime) AS CourtAppearanceDate,ISNULL(cet.EventTypeDescription,et.EventTypeDescription) EventTypeDescription FROM tblEvent e WITH (NOLOCK) LEFT OUTER JOIN tblEventType cet WITH (NOLOCK) ON cet.EventTypeID = @caseEventTypeID LEFT OUTER JOIN tblEventType et WITH (NOLOCK) ON e.EventTypeID=et.EventTypeID WHERE e.EventID=@EventID"
     Private Const _getInitialSequenceNumber As String = "SELECT ISNULL(cc.InitialSequenceNumber,0) AS InitialSequenceNumber FROM tblCaseCharge cc WITH (NOLOCK) WHERE cc.CaseChargeID = @caseChargeID"
@@ -2546,15 +2546,14 @@ Public Class dCCIS
     End Function
 
     ''' <summary>
-    ''' This runs the same case-and-party query as VerifyNoDuplicatePartyIDByCaseIDPartyID. It
-    ''' returns True only when the party has no tblCaseParty row on the case at all, whatever its
-    ''' type.
+    ''' It returns True only when the case has no parcel row of the same display name as the
+    ''' party; the party's other roles on the case do not count.
     ''' </summary>
     Public Function VerifyNoDuplicateParcelByCaseIDPartyID(ByVal caseID As Int64, ByVal partyID As Int64) As Boolean
 
         VerifyNoDuplicateParcelByCaseIDPartyID = False
         Try
-            Using command = NewSqlCommand(_verifyNoDuplicatePartyIDByCaseIDPartyID)
+            Using command = NewSqlCommand(_verifyNoDuplicateParcelByCaseIDPartyID)
                 command.NewParameter.Int64Parameter("@caseID", caseID)
                 command.NewParameter.Int64Parameter("@partyID", partyID)
                 Using reader = command.ExecuteReader
@@ -2569,6 +2568,24 @@ Public Class dCCIS
             Return False
         End Try
     End Function
+
+    ''' <summary>
+    ''' Binds one value of a record built by the key methods above as a parameter of the delete
+    ''' query: 'text' binds the text between the quotes, NULL binds DBNull and a whole number binds
+    ''' that number.
+    ''' </summary>
+    Friend Shared Sub AddRecordParameter(ByVal command As System.Data.SqlClient.SqlCommand, ByVal parameterName As String, ByVal recordValue As String)
+        Dim number As Int64
+        If recordValue.Length > 1 AndAlso recordValue.StartsWith("'") AndAlso recordValue.EndsWith("'") Then
+            command.Parameters.AddWithValue(parameterName, recordValue.Substring(1, recordValue.Length - 2))
+        ElseIf recordValue = "NULL" Then
+            command.Parameters.AddWithValue(parameterName, DBNull.Value)
+        ElseIf Int64.TryParse(recordValue, number) Then
+            command.Parameters.AddWithValue(parameterName, number)
+        Else
+            command.Parameters.AddWithValue(parameterName, recordValue)
+        End If
+    End Sub
 
     ''' <summary>
     ''' Keeps the text before the first space and wraps it in single quotes. For example,

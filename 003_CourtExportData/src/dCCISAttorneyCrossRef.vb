@@ -45,17 +45,16 @@ Public Class dCCISAttorneyCrossRef
         Dim params As String()
         params = queryParams.Split("|"c)
 
-        Dim sqlQueryText As String = queryText
-        sqlQueryText = sqlQueryText.Replace("@CaseID", params(C_CaseID))
-        sqlQueryText = sqlQueryText.Replace("@ClientPartyID", params(C_ClientPartyID))
-        sqlQueryText = sqlQueryText.Replace("@AttPartyID", params(C_AttPartyID))
-        sqlQueryText = sqlQueryText.Replace("@CasePartySubType", params(C_CasePartySubType))
-        sqlQueryText = sqlQueryText.Replace("@CreateDate", params(C_CreateDate))
-        sqlQueryText = sqlQueryText.Replace("@DeactivateDate", params(C_DeactivateDate))
+        Dim da As New SqlDataAdapter(queryText, _connectionString)
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CaseID", params(C_CaseID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@ClientPartyID", params(C_ClientPartyID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@AttPartyID", params(C_AttPartyID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CasePartySubType", params(C_CasePartySubType))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CreateDate", params(C_CreateDate))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@DeactivateDate", params(C_DeactivateDate))
 
         Try
             Dim result As New DataTable("CCISAttorneyCrossRefFile")
-            Dim da As New SqlDataAdapter(sqlQueryText, _connectionString)
             Dim cmd As SqlCommand = da.SelectCommand
             da.Fill(result)
 

@@ -42,14 +42,13 @@ Public Class dCCISCaseName
         Dim params As String()
         params = queryParams.Split("|"c)
 
-        Dim sqlQueryText As String = queryText
-        sqlQueryText = sqlQueryText.Replace("@CaseID", params(C_CaseID))
-        sqlQueryText = sqlQueryText.Replace("@PartyID", params(C_PartyID))
-        sqlQueryText = sqlQueryText.Replace("@CasePartyType", params(C_CasePartyType))
+        Dim da As New SqlDataAdapter(queryText, _connectionString)
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CaseID", params(C_CaseID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@PartyID", params(C_PartyID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CasePartyType", params(C_CasePartyType))
 
         Try
             Dim result As New DataTable("CCISCaseNameFile")
-            Dim da As New SqlDataAdapter(sqlQueryText, _connectionString)
             Dim cmd As SqlCommand = da.SelectCommand
             da.Fill(result)
 

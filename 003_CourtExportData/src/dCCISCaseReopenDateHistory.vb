@@ -43,15 +43,14 @@ Public Class dCCISCaseReopenDateHistory
         Dim params As String()
         params = queryParams.Split("|"c)
 
-        Dim sqlQueryText As String = queryText
-        sqlQueryText = sqlQueryText.Replace("@CaseID", params(C_CaseID))
-        sqlQueryText = sqlQueryText.Replace("@ReopenDate", params(C_ReopenDate))
-        sqlQueryText = sqlQueryText.Replace("@ReopenReason", params(C_ReopenReason))
-        sqlQueryText = sqlQueryText.Replace("@ReopenCloseDate", params(C_ReopenCloseDate))
+        Dim da As New SqlDataAdapter(queryText, _connectionString)
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CaseID", params(C_CaseID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@ReopenDate", params(C_ReopenDate))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@ReopenReason", params(C_ReopenReason))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@ReopenCloseDate", params(C_ReopenCloseDate))
 
         Try
             Dim result As New DataTable("CCISReopenDateHistoryFile")
-            Dim da As New SqlDataAdapter(sqlQueryText, _connectionString)
             Dim cmd As SqlCommand = da.SelectCommand
             da.Fill(result)
 

@@ -50,22 +50,21 @@ Public Class dCCISChargesDetail
         Dim params As String()
         params = queryParams.Split("|"c)
 
-        Dim sqlQueryText As String = queryText
-        sqlQueryText = sqlQueryText.Replace("@ArrestDate", params(C_ArrestDate))
-        sqlQueryText = sqlQueryText.Replace("@OffenseDate", params(C_OffenseDate))
-        sqlQueryText = sqlQueryText.Replace("@ProsecutorFinalAction", params(C_ProsecutorFinalAction))
-        sqlQueryText = sqlQueryText.Replace("@ProsecutorFinalDecisionDate", params(C_ProsecutorFinalDecisionDate))
-        sqlQueryText = sqlQueryText.Replace("@CourtDecisionDate", params(C_CourtDecisionDate))
-        sqlQueryText = sqlQueryText.Replace("@CourtActionTaken", params(C_CourtActionTaken))
-        sqlQueryText = sqlQueryText.Replace("@TrialType", params(C_TrialType))
-        sqlQueryText = sqlQueryText.Replace("@CaseID", params(C_CaseID))
-        sqlQueryText = sqlQueryText.Replace("@InitialStatuteID", params(C_InitialStatuteID))
-        sqlQueryText = sqlQueryText.Replace("@ProsecutorStatuteID", params(C_ProsecutorStatuteID))
-        sqlQueryText = sqlQueryText.Replace("@CourtStatuteID", params(C_CourtStatuteID))
+        Dim da As New SqlDataAdapter(queryText, _connectionString)
+        dCCIS.AddRecordParameter(da.SelectCommand, "@ArrestDate", params(C_ArrestDate))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@OffenseDate", params(C_OffenseDate))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@ProsecutorFinalAction", params(C_ProsecutorFinalAction))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@ProsecutorFinalDecisionDate", params(C_ProsecutorFinalDecisionDate))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CourtDecisionDate", params(C_CourtDecisionDate))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CourtActionTaken", params(C_CourtActionTaken))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@TrialType", params(C_TrialType))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CaseID", params(C_CaseID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@InitialStatuteID", params(C_InitialStatuteID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@ProsecutorStatuteID", params(C_ProsecutorStatuteID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CourtStatuteID", params(C_CourtStatuteID))
 
         Try
             Dim result As New DataTable("CCISChargeFile")
-            Dim da As New SqlDataAdapter(sqlQueryText, _connectionString)
             Dim cmd As SqlCommand = da.SelectCommand
             da.Fill(result)
 

@@ -42,14 +42,13 @@ Public Class dCCISCourtEvents
         Dim params As String()
         params = queryParams.Split("|"c)
 
-        Dim sqlQueryText As String = queryText
-        sqlQueryText = sqlQueryText.Replace("@CaseID", params(C_CaseID))
-        sqlQueryText = sqlQueryText.Replace("@EventID", params(C_EventID))
-        sqlQueryText = sqlQueryText.Replace("@CaseEventTypeID", params(C_CaseEventTypeID))
+        Dim da As New SqlDataAdapter(queryText, _connectionString)
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CaseID", params(C_CaseID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@EventID", params(C_EventID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CaseEventTypeID", params(C_CaseEventTypeID))
 
         Try
             Dim result As New DataTable("CCISCourtEventFile")
-            Dim da As New SqlDataAdapter(sqlQueryText, _connectionString)
             Dim cmd As SqlCommand = da.SelectCommand
             da.Fill(result)
 

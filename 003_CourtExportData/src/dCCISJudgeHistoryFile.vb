@@ -44,16 +44,15 @@ Public Class dCCISJudgeHistoryFile
         Dim params As String()
         params = queryParams.Split("|"c)
 
-        Dim sqlQueryText As String = queryText
-        sqlQueryText = sqlQueryText.Replace("@CaseID", params(C_CaseID))
-        sqlQueryText = sqlQueryText.Replace("@JudgeID", params(C_JudgeID))
-        sqlQueryText = sqlQueryText.Replace("@AssignedDate", params(C_AssignedDate))
-        sqlQueryText = sqlQueryText.Replace("@CreateDate", params(C_CreateDate))
-        sqlQueryText = sqlQueryText.Replace("@UnassignedDate", params(C_UnassignedDate))
+        Dim da As New SqlDataAdapter(queryText, _connectionString)
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CaseID", params(C_CaseID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@JudgeID", params(C_JudgeID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@AssignedDate", params(C_AssignedDate))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CreateDate", params(C_CreateDate))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@UnassignedDate", params(C_UnassignedDate))
 
         Try
             Dim result As New DataTable("CCISJudgeHistoryFile")
-            Dim da As New SqlDataAdapter(sqlQueryText, _connectionString)
             Dim cmd As SqlCommand = da.SelectCommand
             da.Fill(result)
 

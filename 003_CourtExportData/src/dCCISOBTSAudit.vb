@@ -42,14 +42,13 @@ Public Class dCCISOBTSAudit
         Dim params As String()
         params = queryParams.Split("|"c)
 
-        Dim sqlQueryText As String = queryText
-        sqlQueryText = sqlQueryText.Replace("@CaseID", params(C_CaseID))
-        sqlQueryText = sqlQueryText.Replace("@InitialSequenceNumber", params(C_InitialSequenceNumber))
-        sqlQueryText = sqlQueryText.Replace("@OBTSNumber", params(C_OBTSNumber))
+        Dim da As New SqlDataAdapter(queryText, _connectionString)
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CaseID", params(C_CaseID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@InitialSequenceNumber", params(C_InitialSequenceNumber))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@OBTSNumber", params(C_OBTSNumber))
 
         Try
             Dim result As New DataTable("CCISOBTSFile")
-            Dim da As New SqlDataAdapter(sqlQueryText, _connectionString)
             Dim cmd As SqlCommand = da.SelectCommand
             da.Fill(result)
 

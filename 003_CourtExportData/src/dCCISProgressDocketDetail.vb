@@ -44,18 +44,17 @@ Public Class dCCISProgressDocketDetail
         Dim params As String()
         params = queryParams.Split("|"c)
 
-        Dim sqlQueryText As String = queryText
-        sqlQueryText = sqlQueryText.Replace("@CaseID", params(C_CaseID))
-        sqlQueryText = sqlQueryText.Replace("@CCISSequenceNumber", params(C_CCISSequenceNumber))
-        sqlQueryText = sqlQueryText.Replace("@DocketDate", params(C_DocketDate))
-        sqlQueryText = sqlQueryText.Replace("@DocketCodeID", params(C_DocketCodeID))
-        sqlQueryText = sqlQueryText.Replace("@CreateDate", params(C_CreateDate))
+        Dim da As New SqlDataAdapter(queryText, _connectionString)
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CaseID", params(C_CaseID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CCISSequenceNumber", params(C_CCISSequenceNumber))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@DocketDate", params(C_DocketDate))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@DocketCodeID", params(C_DocketCodeID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CreateDate", params(C_CreateDate))
         ' The delete form keeps the stored WHERE; the deleted docket has no ID left to bind.
-        sqlQueryText = sqlQueryText.Replace("@CaseDocketID", "0")
+        da.SelectCommand.Parameters.Add("@CaseDocketID", SqlDbType.Int).Value = 0
 
         Try
             Dim result As New DataTable("CCISProgressDocketFile")
-            Dim da As New SqlDataAdapter(sqlQueryText, _connectionString)
             Dim cmd As SqlCommand = da.SelectCommand
             da.Fill(result)
 

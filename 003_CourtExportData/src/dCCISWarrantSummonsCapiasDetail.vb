@@ -49,21 +49,20 @@ Public Class dCCISWarrantSummonsCapiasDetail
         Dim params As String()
         params = queryParams.Split("|"c)
 
-        Dim sqlQueryText As String = queryText
-        sqlQueryText = sqlQueryText.Replace("@ProcessActionReasonCode", params(C_ProcessActionReasonCode))
-        sqlQueryText = sqlQueryText.Replace("@IssueDate", params(C_IssueDate))
-        sqlQueryText = sqlQueryText.Replace("@ExecuteDate", params(C_ExecuteDate))
-        sqlQueryText = sqlQueryText.Replace("@ExecuteStatusCode", params(C_ExecuteStatusCode))
-        sqlQueryText = sqlQueryText.Replace("@CaseID", params(C_CaseID))
-        sqlQueryText = sqlQueryText.Replace("@PartyJudgeID", params(C_PartyJudgeID))
-        sqlQueryText = sqlQueryText.Replace("@CCISSequenceNumber", params(C_CCISSequenceNumber))
-        sqlQueryText = sqlQueryText.Replace("@ProcessActionTypeID", params(C_ProcessActionTypeID))
-        sqlQueryText = sqlQueryText.Replace("@InitialSequenceNumber", params(C_InitialSequenceNumber))
-        sqlQueryText = sqlQueryText.Replace("@CaseProcessActionCaseChargeID", CaseProcessActionCaseChargeID.ToString)
+        Dim da As New SqlDataAdapter(queryText, _connectionString)
+        dCCIS.AddRecordParameter(da.SelectCommand, "@ProcessActionReasonCode", params(C_ProcessActionReasonCode))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@IssueDate", params(C_IssueDate))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@ExecuteDate", params(C_ExecuteDate))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@ExecuteStatusCode", params(C_ExecuteStatusCode))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CaseID", params(C_CaseID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@PartyJudgeID", params(C_PartyJudgeID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@CCISSequenceNumber", params(C_CCISSequenceNumber))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@ProcessActionTypeID", params(C_ProcessActionTypeID))
+        dCCIS.AddRecordParameter(da.SelectCommand, "@InitialSequenceNumber", params(C_InitialSequenceNumber))
+        da.SelectCommand.Parameters.Add("@CaseProcessActionCaseChargeID", SqlDbType.Int).Value = CaseProcessActionCaseChargeID
 
         Try
             Dim result As New DataTable("CCISWarrantFile")
-            Dim da As New SqlDataAdapter(sqlQueryText, _connectionString)
             Dim cmd As SqlCommand = da.SelectCommand
             da.Fill(result)
 

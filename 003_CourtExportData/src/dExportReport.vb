@@ -26,10 +26,9 @@ Public Class dExportReport
                 cmd.NewParameter.DateTimeParameter("@exportRunDate", exportRunDate)
                 cmd.NewParameter.StringParameter("@exportType", exportType)
                 cmd.NewParameter.StringParameter("@exportStatus", exportStatus)
-                ' Start and end are sent as date-only strings in the thread culture's short date
-                ' pattern, so their time of day is dropped.
-                cmd.NewParameter.StringParameter("@exportStartDate", exportStartDate.Date.ToShortDateString)
-                cmd.NewParameter.StringParameter("@exportEndDate", exportEndDate.Date.ToShortDateString)
+                ' Start and end are sent as dates with their time of day dropped.
+                cmd.NewParameter.DateTimeParameter("@exportStartDate", exportStartDate.Date)
+                cmd.NewParameter.DateTimeParameter("@exportEndDate", exportEndDate.Date)
                 cmd.NewParameter.Int64Parameter("@createByUserID", createByUserID)
                 cmd.NewParameter.DateTimeParameter("@createDate", createDate)
 
