@@ -6,7 +6,7 @@ Public Class ArgumentJobTests
     <Theory>
     <InlineData("-t CCIS -c ELMWOOD -e cv -df 03/08/2024 -dt 03/04/2024", "***|Invalid Date Range=03/08/2024/03/04/2024;===|Unable to Run Export!")>
     <InlineData("-t CCIS -c ELMWOOD -e cv -df 02/30/2024 -dt 03/08/2024", "***|Invalid From Date=02/30/2024;===|Unable to Run Export!")>
-    <InlineData("-t TCATS -c ELMWOOD -e cit -test", "***|Invalid Arguments Length=7;===|Unable to Run Export!;===|Unable to Run Export!")>
+    <InlineData("-t TCATS -c ELMWOOD -e cit extra", "***|Invalid Arguments Length=7;===|Unable to Run Export!;===|Unable to Run Export!")>
     <InlineData("-t XYZ -c ELMWOOD -e cv", "===|Invalid Export Type!")>
     Public Sub MistakeIsLoggedAndNothingIsExported(arguments As String, logged As String)
         Using run As New ProgramRun()

@@ -123,4 +123,15 @@ Public Class QueueRulesTests
             Assert.False(d.GetCaseCourtEventRecordKey("<CaseID>2<CaseID>", key, code, params))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub PartyKeysAreFoundFromThePartyAlone()
+        Dim key As String = Nothing, code As String = Nothing
+        Using d As New dCCIS(_db.ConnectionString)
+            Assert.True(d.GetCasePartyRecordKeyByParty(5, key, code))
+            Assert.Equal({"992024CR000201      000000000000005DEF       ", "OB"}, {key, code})
+            Assert.True(d.GetPartyPrimaryPartyType(4, "PARCEL", key, code))
+            Assert.Equal({"992024CV000101      000000000000004PARCEL    ", "CV"}, {key, code})
+        End Using
+    End Sub
 End Class

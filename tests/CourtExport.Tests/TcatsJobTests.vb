@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>The TCATS export as a user runs it (exactly six arguments), then what it wrote and marked.</summary>
+''' <summary>The TCATS export as a user runs it (six arguments, seven with -test), then what it wrote and marked.</summary>
 Public Class TcatsJobTests
 
     ''' <summary>Runs the program and returns the records of each export file the run added, by code.</summary>
@@ -29,6 +29,16 @@ Public Class TcatsJobTests
                          run.Rows("SELECT ci.CitationID, ci.TCATSFlag, ci.TCATSLastID, ci.SendToTCATS FROM tblCitation ci ORDER BY ci.CitationID").Select(Function(r) String.Join("|", r)))
             Assert.Equal(2, run.Column("SELECT DISTINCT FileName FROM tblTCATS").Count)
             Assert.Contains("TCATS|Finished Export of TCATS.", run.History())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TestSwitchWritesToTheExportsTestFolder()
+        Using run As New ProgramRun()
+            run.Run("-t", "TCATS", "-c", "ELMWOOD", "-e", "cit", "-test")
+
+            Assert.Equal({"11CIT-2001992024CR000201CRTESTCASE20240204"}, run.Lines("ExportsTest/TCATS/cit" & Date.Today.ToString("yyyyMMdd") & "id1.99"))
+            Assert.False(IO.Directory.Exists(IO.Path.Combine(run.WorkFolder, "Exports")))
         End Using
     End Sub
 

@@ -1,8 +1,12 @@
 Imports System.IO
 Imports Court.Export.Business
+Imports Court.Export.Data
 Imports Xunit
 
-''' <summary>The TCATS rules the export rests on: clearances follow their setting, and a reset clears the latest run.</summary>
+''' <summary>
+''' The TCATS rules the export rests on: clearances follow their setting, a citation is listed once,
+''' a reset clears the latest run, and a config value saved again replaces the old one.
+''' </summary>
 <Collection("InProcess")>
 Public Class TcatsRulesTests
     Private ReadOnly _db As SharedDatabase
@@ -34,5 +38,22 @@ Public Class TcatsRulesTests
         Dim reset As New bExportTCATS("TCATS", folder, "dis", False, True, False)
         reset.ResetTCATS()
         Assert.Empty(_db.Column(latestRunData))
+    End Sub
+
+    <Fact>
+    Public Sub ACitationWithSeveralChargesIsListedOnce()
+        Using db As New TestDatabase()
+            ' Traffic citation 2 gets a second charge.
+            db.Execute("INSERT INTO tblCaseCharge (CaseID, CitationID, ChargePhase, InitialSequenceNumber) VALUES (3, 2, 'C', 2)")
+            Assert.Equal({2L, 3L}, New dTCATSCitation(db.ConnectionString).LoadList(True).Select(Function(i) i.ID))
+            Assert.Equal({2L, 3L}, New dTCATSDisposition(db.ConnectionString).LoadList(True).Select(Function(i) i.ID))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ConfigValueSavedAgainReplacesTheOldOne()
+        Assert.True(bConfig.SetValue("AutoDocketTCATS", "1"))
+        Assert.True(bConfig.SetValue("AutoDocketTCATS", "0"))
+        Assert.Equal("0", bConfig.GetValue("AutoDocketTCATS"))
     End Sub
 End Class
