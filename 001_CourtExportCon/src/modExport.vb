@@ -340,9 +340,6 @@ Module modExport
     End Sub
 
     Private Sub InitializeSettingsCCIS()
-        Dim strSetting As String = String.Empty
-        Dim strRunState As String = String.Empty
-
         Try
             ' Get settings
             mCountyCode = bSetting.GetSetting("CountyCode")
@@ -442,7 +439,6 @@ Module modExport
 
     Private Sub InitializeSettingsTCATS()
         Dim strSetting As String = String.Empty
-        Dim strRunState As String = String.Empty
 
         Try
             ' Get settings
