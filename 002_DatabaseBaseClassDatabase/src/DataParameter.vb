@@ -74,7 +74,7 @@ Public Class DataParameter
         Catch ex As System.Exception
             ' This is the only builder that wraps failures in ApplicationException. A handler
             ' that catches only that type will miss failures from the other types.
-            Throw New ApplicationException(("DataCommand.NewParameter.StringParam Exception: " & ControlChars.Lf & "Unable to create new VarChar parameter: " & parameterName & ControlChars.Lf & ex.Message))
+            Throw New ApplicationException("DataCommand.NewParameter.StringParam Exception: " & ControlChars.Lf & "Unable to create new VarChar parameter: " & parameterName & ControlChars.Lf & ex.Message)
         End Try
     End Sub
 
@@ -134,9 +134,9 @@ Public Class DataParameter
                 ' This method sets the value before Add, so a failure leaves the command
                 ' unchanged. The other types call Add first, so a failure while setting the
                 ' value leaves the parameter already in the collection.
-                Dim o As Object = parameter
-                If o Is Nothing Then o = System.DBNull.Value
-                objPar.Value = o
+                Dim parameterValue As Object = parameter
+                If parameterValue Is Nothing Then parameterValue = System.DBNull.Value
+                objPar.Value = parameterValue
             End If
 
             'Add Parameter To Command Parameter Collection
@@ -145,7 +145,7 @@ Public Class DataParameter
         Catch ex As System.Exception
             ' Callers get only the message text. The original exception is not attached, so
             ' its type and stack trace do not reach the caller.
-            Throw New System.Exception(("DBCommand.NewParameter.BinaryParameter Exception: " & ControlChars.Lf & "Unable to create Int parameter: " & parameterName & ControlChars.Lf & ex.Message))
+            Throw New System.Exception("DBCommand.NewParameter.BinaryParameter Exception: " & ControlChars.Lf & "Unable to create Int parameter: " & parameterName & ControlChars.Lf & ex.Message)
         End Try
     End Sub
 
@@ -200,7 +200,7 @@ Public Class DataParameter
             End If
 
         Catch ex As System.Exception
-            Throw New System.Exception(("DBCommand.NewParameter.Int32Param Exception: " & ControlChars.Lf & "Unable to create Int parameter: " & parameterName & ControlChars.Lf & ex.Message))
+            Throw New System.Exception("DBCommand.NewParameter.Int32Param Exception: " & ControlChars.Lf & "Unable to create Int parameter: " & parameterName & ControlChars.Lf & ex.Message)
         End Try
     End Sub
 
@@ -255,7 +255,7 @@ Public Class DataParameter
             End If
 
         Catch ex As System.Exception
-            Throw New System.Exception(("DBCommand.NewParameter.Int32Param Exception: " & ControlChars.Lf & "Unable to create Int parameter: " & parameterName & ControlChars.Lf & ex.Message))
+            Throw New System.Exception("DBCommand.NewParameter.Int32Param Exception: " & ControlChars.Lf & "Unable to create Int parameter: " & parameterName & ControlChars.Lf & ex.Message)
         End Try
     End Sub
 
@@ -284,7 +284,7 @@ Public Class DataParameter
             m_command.Parameters.Add(objPar)
 
         Catch ex As System.Exception
-            Throw New System.Exception(("DBCommand.NewParameter.NullParam Exception: " & ControlChars.Lf & "Unable to create null parameter: " & parameterName & ControlChars.Lf & ex.Message))
+            Throw New System.Exception("DBCommand.NewParameter.NullParam Exception: " & ControlChars.Lf & "Unable to create null parameter: " & parameterName & ControlChars.Lf & ex.Message)
         End Try
     End Sub
 
@@ -351,7 +351,7 @@ Public Class DataParameter
             End If
 
         Catch ex As System.Exception
-            Throw New System.Exception(("DBCommand.NewParameter.NewDateTimeParam Exception: " & ControlChars.Lf & "Unable to create DateTime parameter: " & parameterName & ControlChars.Lf & ex.Message))
+            Throw New System.Exception("DBCommand.NewParameter.NewDateTimeParam Exception: " & ControlChars.Lf & "Unable to create DateTime parameter: " & parameterName & ControlChars.Lf & ex.Message)
         End Try
     End Sub
 
@@ -379,7 +379,7 @@ Public Class DataParameter
             End If
 
         Catch ex As System.Exception
-            Throw New System.Exception(("DBCommand.NewParameter.NewDateTimeParam Exception: " & ControlChars.Lf & "Unable to create DateTime parameter: " & parameterName & ControlChars.Lf & ex.Message))
+            Throw New System.Exception("DBCommand.NewParameter.NewDateTimeParam Exception: " & ControlChars.Lf & "Unable to create DateTime parameter: " & parameterName & ControlChars.Lf & ex.Message)
         End Try
     End Sub
 
@@ -417,7 +417,7 @@ Public Class DataParameter
             End If
 
         Catch ex As System.Exception
-            Throw New System.Exception(("DBCommand.NewParameter.BoolParam Exception: " & ControlChars.Lf & "Unable to create new Bool parameter: " & parameterName & ControlChars.Lf & ex.Message))
+            Throw New System.Exception("DBCommand.NewParameter.BoolParam Exception: " & ControlChars.Lf & "Unable to create new Bool parameter: " & parameterName & ControlChars.Lf & ex.Message)
         End Try
     End Sub
 
@@ -458,7 +458,7 @@ Public Class DataParameter
             End If
 
         Catch ex As System.Exception
-            Throw New System.Exception(("DBCommand.NewParameter.BoolParam Exception: " & ControlChars.Lf & "Unable to create new Bool parameter: " & parameterName & ControlChars.Lf & ex.Message))
+            Throw New System.Exception("DBCommand.NewParameter.BoolParam Exception: " & ControlChars.Lf & "Unable to create new Bool parameter: " & parameterName & ControlChars.Lf & ex.Message)
         End Try
     End Sub
 

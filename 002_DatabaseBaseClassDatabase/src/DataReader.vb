@@ -4,7 +4,7 @@
 ''' </summary>
 Public Class DataReader
     Implements IDisposable
-    ' Methods
+
     Public Sub New(ByVal command As IDbCommand)
         m_command = command
     End Sub
@@ -39,7 +39,7 @@ Public Class DataReader
         Return Me.m_reader.NextResult
 
     End Function
-    ' Properties
+
     Public Function IsDBNull(ByVal columnName As String) As Boolean
 
         ' There is no IsClosed check here. An unknown column name fails in the reader's indexer.
@@ -543,8 +543,7 @@ Public Class DataReader
                 ' message.
                 Case Else
                     Throw New ApplicationException( _
-                       String.Format(CType(Globalization.CultureInfo.CurrentUICulture, _
-                                           IFormatProvider), _
+                       String.Format(Globalization.CultureInfo.CurrentUICulture, _
                                      "Unhandled database type ({0}) for column '{1}' in unknown query", _
                              columnType.ToString(), _
                              columnName))
@@ -627,8 +626,7 @@ Public Class DataReader
                 ' The column index, not a name, is put into the message for an unhandled type.
                 Case Else
                     Throw New ApplicationException( _
-                       String.Format(CType(Globalization.CultureInfo.CurrentUICulture, _
-                                           IFormatProvider), _
+                       String.Format(Globalization.CultureInfo.CurrentUICulture, _
                                      "Unhandled database type ({0}) for column '{1}' in unknown query", _
                              columnType.ToString(), _
                              columnIndex))
@@ -658,7 +656,7 @@ Public Class DataReader
     ''' <summary>Dispose of the database connection.</summary>
     ''' <remarks>This method is not overridable.
     ''' Do not make this method overridable in a derived class.</remarks>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements System.IDisposable.Dispose
 
         Dispose(True)
 
@@ -706,17 +704,8 @@ Public Class DataReader
 
     End Sub
 
-    ''' <remarks>This method implements the Dispose method of the 
-    ''' <see cref="IDisposable" /> interface.</remarks>
-    Public Sub Dispose1() Implements System.IDisposable.Dispose
-        ' This is the interface entry point, so both names run the same dispose path and suppress
-        ' finalization.
-        Dispose()
-    End Sub
-
 #End Region
 
-    ' Properties
     Public ReadOnly Property Reader() As IDataReader
         Get
             ' This is Nothing before Execute and after Dispose. Closing it directly makes the Read
@@ -730,7 +719,7 @@ Public Class DataReader
             Return Me.m_command
         End Get
     End Property
-    ' Fields
+
     Private m_command As IDbCommand
     Private m_reader As IDataReader
     Private m_disposed As Boolean = False
