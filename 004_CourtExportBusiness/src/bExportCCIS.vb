@@ -464,39 +464,39 @@ Public Class bExportCCIS
       ' Rows whose name type in column 8 is blank produce no record at all. DBNull.ToString gives
       ' an empty string, so a null name type is skipped the same way. Column 1 is never read; the
       ' update type comes from iUpdateType.
-      If pRow.Item(8).ToString.Trim <> String.Empty Then 'name type
+      If pRow.Item(CaseNameFile.NameType).ToString.Trim <> String.Empty Then 'name type
         ' Each field is padded to its width by FormatField and then trimmed, so the width only
         ' caps the length. "AB" in a 20-wide field is written as "AB", and a 25-character value
         ' keeps its first 20. Every field, the last included, is followed by "|".
-        oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.RecordType), 2).Trim & "|")
         oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-        oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-        oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-        oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-        oStr.Append(FormatField(pRow.Item(5), 15).Trim & "|") 'Person Id No
-        oStr.Append(FormatField(pRow.Item(6), 9).Trim & "|") 'Social Security No.
-        oStr.Append(FormatField(pRow.Item(7), 30).Trim & "|") 'Party Name
-        oStr.Append(FormatField(pRow.Item(8), 4).Trim & "|") 'Name Type
-        oStr.Append(FormatField(pRow.Item(9), 10).Trim & "|") 'Party DOB
-        oStr.Append(FormatField(pRow.Item(10), 1).Trim & "|") 'Party Gender
-        oStr.Append(FormatField(pRow.Item(11), 1).Trim & "|") 'Party Race
-        oStr.Append(FormatField(pRow.Item(12), 25).Trim & "|") 'Party Street Address 1
-        oStr.Append(FormatField(pRow.Item(13), 25).Trim & "|") 'Party Street Address 2
-        oStr.Append(FormatField(pRow.Item(14), 35).Trim & "|") 'City State Zip
-        oStr.Append(FormatField(pRow.Item(15), 2).Trim & "|") 'Party Privacy Indicator
-        oStr.Append(FormatField(pRow.Item(16), 25).Trim & "|") 'Florida Drivers Lic No
-        oStr.Append(FormatField(pRow.Item(17), 30).Trim & "|") 'Last Name
-        oStr.Append(FormatField(pRow.Item(18), 20).Trim & "|") 'First Name
-        oStr.Append(FormatField(pRow.Item(19), 20).Trim & "|") 'Middle name
-        oStr.Append(FormatField(pRow.Item(20), 1).Trim & "|") 'Suffix
-        oStr.Append(FormatField(pRow.Item(21), 60).Trim & "|") 'Place of Birth
-        oStr.Append(FormatField(pRow.Item(22), 10).Trim & "|") 'Date of Death
-        oStr.Append(FormatField(pRow.Item(23), 10).Trim & "|") 'OBTS Number
-        oStr.Append(FormatField(pRow.Item(24), 8).Trim & "|") 'SID
-        oStr.Append(FormatField(pRow.Item(25), 1).Trim & "|") 'Domestic Violence indicator
-        oStr.Append(FormatField(pRow.Item(26), 2).Trim & "|") 'Address Country
-        oStr.Append(FormatField(pRow.Item(27), 15).Trim & "|") 'Primary Party PIN
-        oStr.Append(FormatField(pRow.Item(28), 1).Trim & "|") 'Juvenile Indicator
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.CountyCode), 2).Trim & "|") 'County No.
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.PIN), 15).Trim & "|") 'Person Id No
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.SSN), 9).Trim & "|") 'Social Security No.
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.Name), 30).Trim & "|") 'Party Name
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.NameType), 4).Trim & "|") 'Name Type
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.DOB), 10).Trim & "|") 'Party DOB
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.Gender), 1).Trim & "|") 'Party Gender
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.Race), 1).Trim & "|") 'Party Race
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.PartyAddress1), 25).Trim & "|") 'Party Street Address 1
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.PartyAddress2), 25).Trim & "|") 'Party Street Address 2
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.PartyCityStateZip), 35).Trim & "|") 'City State Zip
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.PrivacyCode), 2).Trim & "|") 'Party Privacy Indicator
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.DLNumber), 25).Trim & "|") 'Florida Drivers Lic No
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.LastName), 30).Trim & "|") 'Last Name
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.FirstName), 20).Trim & "|") 'First Name
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.MiddleName), 20).Trim & "|") 'Middle name
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.Suffix), 1).Trim & "|") 'Suffix
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.PlaceOfBirth), 60).Trim & "|") 'Place of Birth
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.DateOfDeath), 10).Trim & "|") 'Date of Death
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.OBTSNumber), 10).Trim & "|") 'OBTS Number
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.SID), 8).Trim & "|") 'SID
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.DomesticViolenceIndicator), 1).Trim & "|") 'Domestic Violence indicator
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.AddressCountry), 2).Trim & "|") 'Address Country
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.PrimaryPartyPIN), 15).Trim & "|") 'Primary Party PIN
+        oStr.Append(FormatField(pRow.Item(CaseNameFile.JuvenileIndicator), 1).Trim & "|") 'Juvenile Indicator
         ' Records end with a single line feed, Chr(10), with no carriage return; the trailer
         ' record ends the same way.
         oStr.Append(Chr(10)) 'Line Feed
@@ -517,43 +517,43 @@ Public Class bExportCCIS
   Protected Function ExportCCISCaseDataFileRecord(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 20).Trim & "|") 'Case No.
-      oStr.Append(FormatField(pRow.Item(6), 10).Trim & "|") 'Case open date
-      oStr.Append(FormatField(pRow.Item(7), 2).Trim & "|") 'Court Type
-      oStr.Append(FormatField(pRow.Item(8), 40).Trim & "|") 'Court Type Desc.
-      oStr.Append(FormatField(pRow.Item(9), 30).Trim & "|") 'Judge Name
-      oStr.Append(FormatField(pRow.Item(10), 1).Trim & "|") 'Warr./Cap./Summons Outst.
-      oStr.Append(FormatField(pRow.Item(11), 10).Trim & "|") 'Reopen Date
-      oStr.Append(FormatField(pRow.Item(12), 1).Trim & "|") 'Reopen Reason
-      oStr.Append(FormatField(pRow.Item(13), 10).Trim & "|") 'Reopen Close Date
-      oStr.Append(FormatField(pRow.Item(14), 40).Trim & "|") 'Case Status
-      oStr.Append(FormatField(pRow.Item(15), 10).Trim & "|") 'Appeal date
-      oStr.Append(FormatField(pRow.Item(16), 10).Trim & "|") 'Last docket date
-      oStr.Append(FormatField(pRow.Item(17), 10).Trim & "|") 'Last Disp date
-      oStr.Append(FormatField(pRow.Item(18), 1).Trim & "|") 'Contested
-      oStr.Append(FormatField(pRow.Item(19), 1).Trim & "|") 'Jury Trial
-      oStr.Append(FormatField(pRow.Item(20), 30).Trim & "|") 'Judge at Dispo
-      oStr.Append(FormatField(pRow.Item(21), 1).Trim & "|") 'Security Flag
-      oStr.Append(FormatField(pRow.Item(22), 1).Trim & "|") 'Closed Case
-      oStr.Append(FormatField(pRow.Item(23), 255).Trim & "|") 'Case Web Url
-      oStr.Append(FormatField(pRow.Item(24), 10).Trim & "|") 'Case System Entry Date
-      oStr.Append(FormatField(pRow.Item(25), 3).Trim & "|") 'SRS Category
-      oStr.Append(FormatField(pRow.Item(26), 2).Trim & "|") 'Special Report Category
-      oStr.Append(FormatField(pRow.Item(27), 2).Trim & "|") 'SRS Disposition Type
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CaseNumber), 20).Trim & "|") 'Case No.
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CaseOpenDate), 10).Trim & "|") 'Case open date
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CourtType), 2).Trim & "|") 'Court Type
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CourtTypeDescription), 40).Trim & "|") 'Court Type Desc.
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.JudgeName), 30).Trim & "|") 'Judge Name
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.OutstandingWarrantSummonCapias), 1).Trim & "|") 'Warr./Cap./Summons Outst.
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.ReOpenDate), 10).Trim & "|") 'Reopen Date
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.ReOpenReason), 1).Trim & "|") 'Reopen Reason
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.ReOpenCloseDate), 10).Trim & "|") 'Reopen Close Date
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CaseStatusDescription), 40).Trim & "|") 'Case Status
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.AppealDate), 10).Trim & "|") 'Appeal date
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.LastDocketDate), 10).Trim & "|") 'Last docket date
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.DispositionDate), 10).Trim & "|") 'Last Disp date
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.Contested), 1).Trim & "|") 'Contested
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.JuryTrial), 1).Trim & "|") 'Jury Trial
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.JudgeAtDisposition), 30).Trim & "|") 'Judge at Dispo
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.SecurityFlag), 1).Trim & "|") 'Security Flag
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.ClosedCase), 1).Trim & "|") 'Closed Case
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CourtCaseWebUrl), 255).Trim & "|") 'Case Web Url
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CaseSystemEntryDate), 10).Trim & "|") 'Case System Entry Date
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.SRSCategory), 3).Trim & "|") 'SRS Category
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.SpecialReportCategory), 2).Trim & "|") 'Special Report Category
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.SRSDispositionType), 2).Trim & "|") 'SRS Disposition Type
       ' Money columns are formatted only when they arrive as Decimal, Int16 or Int32. A Double or
       ' a null value gives an empty field. A Decimal of 2500 gives "$2,500.00".
-      oStr.Append(FormatField(pRow.Item(28), 19, "L", " ", "$###,###,###,##0.00").Trim & "|") 'Estimated Estate Value
-      oStr.Append(FormatField(pRow.Item(29), 19, "L", " ", "$###,###,###,##0.00").Trim & "|") 'Probate Bond Amount
-      oStr.Append(FormatField(pRow.Item(30), 1).Trim & "|") 'Estate Tax
-      oStr.Append(FormatField(pRow.Item(31), 1).Trim & "|") 'Heirs
-      oStr.Append(FormatField(pRow.Item(32), 30).Trim & "|") 'Division
-      oStr.Append(FormatField(pRow.Item(33), 2).Trim & "|") 'Case Viewing Matrix
-      oStr.Append(FormatField(pRow.Item(34), 1).Trim & "|") 'Case Status Code
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.EstimatedEstatevalue), 19, "L", " ", "$###,###,###,##0.00").Trim & "|") 'Estimated Estate Value
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.ProbateBondAmount), 19, "L", " ", "$###,###,###,##0.00").Trim & "|") 'Probate Bond Amount
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.EstateTax), 1).Trim & "|") 'Estate Tax
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.Heirs), 1).Trim & "|") 'Heirs
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.Division), 30).Trim & "|") 'Division
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CaseViewingMatrix), 2).Trim & "|") 'Case Viewing Matrix
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CaseStatusCode), 1).Trim & "|") 'Case Status Code
       oStr.Append(Chr(10))
       msRecord = oStr.ToString
       WriteRecord(True)
@@ -575,12 +575,12 @@ Public Class bExportCCIS
       oStr.Append(FormatField("02", 2).Trim & "|")
       oStr.Append(FormatField("D", 1).Trim & "|")
       oStr.Append(FormatField(CCISCountyCode, 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 20).Trim & "|") 'Case No.
-      oStr.Append(FormatField(pRow.Item(6), 10).Trim & "|") 'Case open date
-      oStr.Append(FormatField(pRow.Item(7), 2).Trim & "|") 'Court Type
-      oStr.Append(FormatField(pRow.Item(8), 40).Trim & "|") 'Court Type Desc.
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CaseNumber), 20).Trim & "|") 'Case No.
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CaseOpenDate), 10).Trim & "|") 'Case open date
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CourtType), 2).Trim & "|") 'Court Type
+      oStr.Append(FormatField(pRow.Item(CaseDataFile.CourtTypeDescription), 40).Trim & "|") 'Court Type Desc.
       oStr.Append(FormatField(String.Empty, 30).Trim & "|") 'Judge Name
       oStr.Append(FormatField("N", 1).Trim & "|") 'Warr./Cap./Summons Outst.
       oStr.Append(FormatField(String.Empty, 10).Trim & "|") 'Reopen Date
@@ -623,28 +623,28 @@ Public Class bExportCCIS
   Protected Function ExportCCISCourtEventsDetailFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(CourtEventsDetailFile.RecordType), 2).Trim & "|")
       ' A court event whose column 14 reads "CANCEL" is sent as a delete regardless of
       ' iUpdateType. The value is padded to 6 and cut to 6 characters but not trimmed, so
       ' "Cancelled" matches, while anything shorter than 6 characters gets leading spaces and
       ' never does. Column 14 itself is not written.
-      If FormatField(pRow.Item(14), 6).ToUpper = "CANCEL" Then
+      If FormatField(pRow.Item(CourtEventsDetailFile.CourtResultCCISCode), 6).ToUpper = "CANCEL" Then
         oStr.Append(FormatField("D", 1).Trim & "|")
       Else
         oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
       End If
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 19).Trim & "|") 'Court Appearance date
-      oStr.Append(FormatField(pRow.Item(6), 30).Trim & "|") 'Judge Name
-      oStr.Append(FormatField(pRow.Item(7), 40).Trim & "|") 'Docket Type
-      oStr.Append(FormatField(pRow.Item(8), 5).Trim & "|") 'Court Appearance Time
-      oStr.Append(FormatField(pRow.Item(9), 30).Trim & "|") 'Court Location
-      oStr.Append(FormatField(pRow.Item(10), 6).Trim & "|") 'Court Room
-      oStr.Append(FormatField(pRow.Item(11), 30).Trim & "|") 'Plaintiff Attorney Name
-      oStr.Append(FormatField(pRow.Item(12), 30).Trim & "|") 'Defendant Attorney Name
-      oStr.Append(FormatField(pRow.Item(13), 30).Trim & "|") 'Division
+      oStr.Append(FormatField(pRow.Item(CourtEventsDetailFile.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(CourtEventsDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(CourtEventsDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(CourtEventsDetailFile.CourtAppearanceDate), 19).Trim & "|") 'Court Appearance date
+      oStr.Append(FormatField(pRow.Item(CourtEventsDetailFile.JudgeName), 30).Trim & "|") 'Judge Name
+      oStr.Append(FormatField(pRow.Item(CourtEventsDetailFile.DocketType), 40).Trim & "|") 'Docket Type
+      oStr.Append(FormatField(pRow.Item(CourtEventsDetailFile.CourtAppearanceTime), 5).Trim & "|") 'Court Appearance Time
+      oStr.Append(FormatField(pRow.Item(CourtEventsDetailFile.CourtLocation), 30).Trim & "|") 'Court Location
+      oStr.Append(FormatField(pRow.Item(CourtEventsDetailFile.CourtRoom), 6).Trim & "|") 'Court Room
+      oStr.Append(FormatField(pRow.Item(CourtEventsDetailFile.PlaintiffAttorneyName), 30).Trim & "|") 'Plaintiff Attorney Name
+      oStr.Append(FormatField(pRow.Item(CourtEventsDetailFile.DefendantAttorneyName), 30).Trim & "|") 'Defendant Attorney Name
+      oStr.Append(FormatField(pRow.Item(CourtEventsDetailFile.Division), 30).Trim & "|") 'Division
       oStr.Append(Chr(10))
 
       msRecord = oStr.ToString
@@ -661,18 +661,18 @@ Public Class bExportCCIS
   Protected Function ExportCCISFinancialDetailFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(FinancialDetailFile.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 15).Trim & "|") 'Charge Seq No.
-      oStr.Append(FormatField(pRow.Item(6), 15, "L", " ", "$###,###,##0.00").Trim & "|") 'total amount due
-      oStr.Append(FormatField(pRow.Item(7), 15, "L", " ", "$###,###,##0.00").Trim & "|") 'total amount paid
-      oStr.Append(FormatField(pRow.Item(8), 15, "L", " ", "$###,###,##0.00").Trim & "|") 'total restitution due
-      oStr.Append(FormatField(pRow.Item(9), 15, "L", " ", "$###,###,##0.00").Trim & "|") 'total restitution paid
-      oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'last payment date
-      oStr.Append(FormatField(pRow.Item(11), 15, "L", " ", "$###,###,##0.00").Trim & "|") 'attorney lien assessment amount
+      oStr.Append(FormatField(pRow.Item(FinancialDetailFile.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(FinancialDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(FinancialDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(FinancialDetailFile.ChargeSequenceNumber), 15).Trim & "|") 'Charge Seq No.
+      oStr.Append(FormatField(pRow.Item(FinancialDetailFile.TotalAmountDue), 15, "L", " ", "$###,###,##0.00").Trim & "|") 'total amount due
+      oStr.Append(FormatField(pRow.Item(FinancialDetailFile.TotalAmountPaid), 15, "L", " ", "$###,###,##0.00").Trim & "|") 'total amount paid
+      oStr.Append(FormatField(pRow.Item(FinancialDetailFile.TotalRestitutionDue), 15, "L", " ", "$###,###,##0.00").Trim & "|") 'total restitution due
+      oStr.Append(FormatField(pRow.Item(FinancialDetailFile.TotalTestitutionPaid), 15, "L", " ", "$###,###,##0.00").Trim & "|") 'total restitution paid
+      oStr.Append(FormatField(pRow.Item(FinancialDetailFile.LastPaymentDate), 10).Trim & "|") 'last payment date
+      oStr.Append(FormatField(pRow.Item(FinancialDetailFile.AttorneyLienAssessmentAmount), 15, "L", " ", "$###,###,##0.00").Trim & "|") 'attorney lien assessment amount
       oStr.Append(Chr(10))
 
       msRecord = oStr.ToString
@@ -689,21 +689,21 @@ Public Class bExportCCIS
   Protected Function ExportCCISProgressDocketDetailFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 14).Trim & "|") 'Docket Identifier
-      oStr.Append(FormatField(pRow.Item(6), 10).Trim & "|") 'Docket Action Date
-      oStr.Append(FormatField(pRow.Item(7), 10).Trim & "|") 'Docket Code
-      oStr.Append(FormatField(pRow.Item(8), 255).Trim & "|") 'Docket Text
-      oStr.Append(FormatField(pRow.Item(9), 255).Trim & "|") 'County Info
-      oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'System Entry Date
-      oStr.Append(FormatField(pRow.Item(11), 2).Trim & "|") 'Non Activity Flag
-      oStr.Append(FormatField(pRow.Item(12), 1).Trim & "|") 'Docket Security
-      oStr.Append(FormatField(pRow.Item(13), 5).Trim & "|") 'Page Count
-      oStr.Append(FormatField(pRow.Item(14), 5).Trim & "|") 'Local Sequence Number
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.DocketIdentifier), 14).Trim & "|") 'Docket Identifier
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.DocketActionDate), 10).Trim & "|") 'Docket Action Date
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.DocketCode), 10).Trim & "|") 'Docket Code
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.DocketText), 255).Trim & "|") 'Docket Text
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.CountyInfo), 255).Trim & "|") 'County Info
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.SystemEntryDate), 10).Trim & "|") 'System Entry Date
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.NonActivityFlag), 2).Trim & "|") 'Non Activity Flag
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.DocketSecurity), 1).Trim & "|") 'Docket Security
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.PageCount), 5).Trim & "|") 'Page Count
+      oStr.Append(FormatField(pRow.Item(CaseProgressDocket.LocalSequenceNumber), 5).Trim & "|") 'Local Sequence Number
       oStr.Append(Chr(10))
 
       msRecord = oStr.ToString
@@ -720,13 +720,13 @@ Public Class bExportCCIS
   Protected Function ExportCCISCaseNameTypeFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(NameTypeFile.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 15).Trim & "|") 'Person Id No
-      oStr.Append(FormatField(pRow.Item(6), 4).Trim & "|") 'Name Type
+      oStr.Append(FormatField(pRow.Item(NameTypeFile.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(NameTypeFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(NameTypeFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(NameTypeFile.PersonalIdentificationNumber), 15).Trim & "|") 'Person Id No
+      oStr.Append(FormatField(pRow.Item(NameTypeFile.NameType), 4).Trim & "|") 'Name Type
       oStr.Append(Chr(10)) 'Line Feed
 
       msRecord = oStr.ToString
@@ -743,14 +743,14 @@ Public Class bExportCCIS
   Protected Function ExportCCISCaseReopenHistoryFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(ReopenDateHistory.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 10).Trim & "|") 'Reopen date
-      oStr.Append(FormatField(pRow.Item(6), 1).Trim & "|") 'Reopen Reason
-      oStr.Append(FormatField(pRow.Item(7), 10).Trim & "|") 'Reopen close date
+      oStr.Append(FormatField(pRow.Item(ReopenDateHistory.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(ReopenDateHistory.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(ReopenDateHistory.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(ReopenDateHistory.ReopenDate), 10).Trim & "|") 'Reopen date
+      oStr.Append(FormatField(pRow.Item(ReopenDateHistory.ReopenReason), 1).Trim & "|") 'Reopen Reason
+      oStr.Append(FormatField(pRow.Item(ReopenDateHistory.ReopenCloseDate), 10).Trim & "|") 'Reopen close date
       oStr.Append(Chr(10))
 
       msRecord = oStr.ToString
@@ -767,17 +767,17 @@ Public Class bExportCCIS
   Protected Function ExportCCISAttorneyCrossReferenceFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(AttorneyCrossReference.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 15).Trim & "|") 'Client Pin
-      oStr.Append(FormatField(pRow.Item(6), 8).Trim & "|") 'FL Bar Number
-      oStr.Append(FormatField(pRow.Item(7), 2).Trim & "|") 'Attorney Type
-      oStr.Append(FormatField(pRow.Item(8), 10).Trim & "|") 'Appointment Date
-      oStr.Append(FormatField(pRow.Item(9), 30).Trim & "|") 'Appointing Judge
-      oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'Withdrawal Date
+      oStr.Append(FormatField(pRow.Item(AttorneyCrossReference.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(AttorneyCrossReference.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(AttorneyCrossReference.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(AttorneyCrossReference.ClientPin), 15).Trim & "|") 'Client Pin
+      oStr.Append(FormatField(pRow.Item(AttorneyCrossReference.FloridaBarNumber), 8).Trim & "|") 'FL Bar Number
+      oStr.Append(FormatField(pRow.Item(AttorneyCrossReference.AttorneyType), 2).Trim & "|") 'Attorney Type
+      oStr.Append(FormatField(pRow.Item(AttorneyCrossReference.AppointmentDate), 10).Trim & "|") 'Appointment Date
+      oStr.Append(FormatField(pRow.Item(AttorneyCrossReference.AppointingJudge), 30).Trim & "|") 'Appointing Judge
+      oStr.Append(FormatField(pRow.Item(AttorneyCrossReference.WithdrawalDate), 10).Trim & "|") 'Withdrawal Date
       oStr.Append(Chr(10))
 
       msRecord = oStr.ToString
@@ -794,15 +794,15 @@ Public Class bExportCCIS
   Protected Function ExportCCISParcelFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(ParcelFile.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 20).Trim & "|") 'Parcel Id
-      oStr.Append(FormatField(pRow.Item(6), 10).Trim & "|") 'Clerk file date
-      oStr.Append(FormatField(pRow.Item(7), 10).Trim & "|") 'Disposition Date
-      oStr.Append(FormatField(pRow.Item(8), 2).Trim & "|") 'SRS Disposition Type
+      oStr.Append(FormatField(pRow.Item(ParcelFile.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(ParcelFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(ParcelFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(ParcelFile.ParcelID), 20).Trim & "|") 'Parcel Id
+      oStr.Append(FormatField(pRow.Item(ParcelFile.ClerkFileDate), 10).Trim & "|") 'Clerk file date
+      oStr.Append(FormatField(pRow.Item(ParcelFile.DispositionDate), 10).Trim & "|") 'Disposition Date
+      oStr.Append(FormatField(pRow.Item(ParcelFile.SRSDispositionType), 2).Trim & "|") 'SRS Disposition Type
       oStr.Append(Chr(10))
 
       msRecord = oStr.ToString
@@ -819,37 +819,37 @@ Public Class bExportCCIS
   Protected Function ExportCCISChargesDetailFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 15).Trim & "|") 'Seq No.
-      oStr.Append(FormatField(pRow.Item(6), 10).Trim & "|") 'Initial Status Date.
-      oStr.Append(FormatField(pRow.Item(7), 10).Trim & "|") 'Offense Date
-      oStr.Append(FormatField(pRow.Item(8), 14).Trim & "|") 'Fl Initial statute Number.
-      oStr.Append(FormatField(pRow.Item(9), 60).Trim & "|") 'FL Initial status desc.
-      oStr.Append(FormatField(pRow.Item(10), 1).Trim & "|") 'Prosecutor action
-      oStr.Append(FormatField(pRow.Item(11), 14).Trim & "|") 'FL Prossecutor statute Number
-      oStr.Append(FormatField(pRow.Item(12), 60).Trim & "|") 'FL Prossecutor status desc.
-      oStr.Append(FormatField(pRow.Item(13), 10).Trim & "|") 'Prossecutor Decision Date
-      oStr.Append(FormatField(pRow.Item(14), 14).Trim & "|") 'FL Court Statute Number.
-      oStr.Append(FormatField(pRow.Item(15), 60).Trim & "|") 'FL Court Status desc.
-      oStr.Append(FormatField(pRow.Item(16), 10).Trim & "|") 'Court decision date
-      oStr.Append(FormatField(pRow.Item(17), 2).Trim & "|") 'Court action.
-      oStr.Append(FormatField(pRow.Item(18), 10).Trim & "|") 'D6 date.
-      oStr.Append(FormatField(pRow.Item(19), 1).Trim & "|") 'Trial, jury/nonjury
-      oStr.Append(FormatField(pRow.Item(20), 6).Trim & "|") 'Traffic Status code
-      oStr.Append(FormatField(pRow.Item(21), 10).Trim & "|") 'Citation date
-      oStr.Append(FormatField(pRow.Item(22), 10).Trim & "|") 'Citation number
-      oStr.Append(FormatField(pRow.Item(23), 1).Trim & "|") 'Final plea.
-      oStr.Append(FormatField(pRow.Item(24), 1).Trim & "|") 'Initial charge level
-      oStr.Append(FormatField(pRow.Item(25), 1).Trim & "|") 'Initial charge degree
-      oStr.Append(FormatField(pRow.Item(26), 1).Trim & "|") 'Prossecutor charge level
-      oStr.Append(FormatField(pRow.Item(27), 1).Trim & "|") 'Prossecutor charge degree
-      oStr.Append(FormatField(pRow.Item(28), 4).Trim & "|") 'Prosecutor charge count
-      oStr.Append(FormatField(pRow.Item(29), 1).Trim & "|") 'Court charge level.
-      oStr.Append(FormatField(pRow.Item(30), 1).Trim & "|") 'Court charge degree.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.ChargeSequenceNumber), 15).Trim & "|") 'Seq No.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.InitialStatusDate), 10).Trim & "|") 'Initial Status Date.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.OffenseDate), 10).Trim & "|") 'Offense Date
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.FLInitialStatuteNumber), 14).Trim & "|") 'Fl Initial statute Number.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.FLInitialStatuteDescription), 60).Trim & "|") 'FL Initial status desc.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.ProsecutorAction), 1).Trim & "|") 'Prosecutor action
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.FLProsecutorStatuteNumber), 14).Trim & "|") 'FL Prossecutor statute Number
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.FLProsecutorStatuteDescription), 60).Trim & "|") 'FL Prossecutor status desc.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.ProsecutorDecisionDate), 10).Trim & "|") 'Prossecutor Decision Date
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.FLCourtStatuteNumber), 14).Trim & "|") 'FL Court Statute Number.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.FLCourtStatuteDescription), 60).Trim & "|") 'FL Court Status desc.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.CourtDecisionDate), 10).Trim & "|") 'Court decision date
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.CourtAction), 2).Trim & "|") 'Court action.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.D6Date), 10).Trim & "|") 'D6 date.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.TrialType), 1).Trim & "|") 'Trial, jury/nonjury
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.TrafficDispositionCode), 6).Trim & "|") 'Traffic Status code
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.CitationIssued), 10).Trim & "|") 'Citation date
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.CitationNumber), 10).Trim & "|") 'Citation number
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.FinalPlea), 1).Trim & "|") 'Final plea.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.InitialChargeLevel), 1).Trim & "|") 'Initial charge level
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.InitialChargeDegree), 1).Trim & "|") 'Initial charge degree
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.ProsecutorChargeLevel), 1).Trim & "|") 'Prossecutor charge level
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.ProsecutorChargeDegree), 1).Trim & "|") 'Prossecutor charge degree
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.ProsecutorChargeCount), 4).Trim & "|") 'Prosecutor charge count
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.CourtChargeLevel), 1).Trim & "|") 'Court charge level.
+      oStr.Append(FormatField(pRow.Item(ChargesDetailFile.CourtChargeDegree), 1).Trim & "|") 'Court charge degree.
       oStr.Append(Chr(10))
 
       msRecord = oStr.ToString
@@ -866,19 +866,19 @@ Public Class bExportCCIS
   Protected Function ExportCCISWarrantsCapiasSummonsFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(WarrantsCapiasSummonsFile.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 15).Trim & "|") 'Seq No
-      oStr.Append(FormatField(pRow.Item(6), 15).Trim & "|") 'warrant no
-      oStr.Append(FormatField(pRow.Item(7), 20).Trim & "|") 'action ordered
-      oStr.Append(FormatField(pRow.Item(8), 30).Trim & "|") 'issuing judge
-      oStr.Append(FormatField(pRow.Item(9), 10).Trim & "|") 'issue date
-      oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'execution date
-      oStr.Append(FormatField(pRow.Item(11), 1).Trim & "|") 'execution status
-      oStr.Append(FormatField(pRow.Item(12), 30).Trim & "|") 'Division
+      oStr.Append(FormatField(pRow.Item(WarrantsCapiasSummonsFile.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(WarrantsCapiasSummonsFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(WarrantsCapiasSummonsFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(WarrantsCapiasSummonsFile.ChargeSequenceNumber), 15).Trim & "|") 'Seq No
+      oStr.Append(FormatField(pRow.Item(WarrantsCapiasSummonsFile.WarrantSequenceNumber), 15).Trim & "|") 'warrant no
+      oStr.Append(FormatField(pRow.Item(WarrantsCapiasSummonsFile.ActionOrdered), 20).Trim & "|") 'action ordered
+      oStr.Append(FormatField(pRow.Item(WarrantsCapiasSummonsFile.IssuingJudge), 30).Trim & "|") 'issuing judge
+      oStr.Append(FormatField(pRow.Item(WarrantsCapiasSummonsFile.IssueDate), 10).Trim & "|") 'issue date
+      oStr.Append(FormatField(pRow.Item(WarrantsCapiasSummonsFile.ExecutionDate), 10).Trim & "|") 'execution date
+      oStr.Append(FormatField(pRow.Item(WarrantsCapiasSummonsFile.ExecutionStatus), 1).Trim & "|") 'execution status
+      oStr.Append(FormatField(pRow.Item(WarrantsCapiasSummonsFile.Division), 30).Trim & "|") 'Division
       oStr.Append(Chr(10))
 
       msRecord = oStr.ToString
@@ -894,7 +894,7 @@ Public Class bExportCCIS
 #Region "ExportCCISSentenceDetailFile"
   Protected Function ExportCCISSentenceDetailFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = Nothing
-    Dim SentenceNumber As String = String.Empty
+    Dim ConfinementType As String = String.Empty
     Dim CCISLifeDeathTest As String = String.Empty
     Dim FLPDCode As String = String.Empty
     Dim CCISSentenceCCISCode As String = String.Empty
@@ -903,15 +903,11 @@ Public Class bExportCCIS
     Try
 
       'DOT CODE
-      oStr = New StringBuilder
       ' The three-character cut leaves only "LIF" or "DEA" from a longer code. A value of two
       ' characters or fewer never matches.
-      oStr.Append(FormatField(pRow.Item(13), 3).Trim)
-      CCISLifeDeathTest = oStr.ToString
+      CCISLifeDeathTest = FormatField(pRow.Item(SentenceDetailFile.MinConfinementCode), 3).Trim
       'SENTENCING CODE
-      oStr = New StringBuilder
-      oStr.Append(FormatField(pRow.Item(17), 3).Trim)
-      FLPDCode = oStr.ToString
+      FLPDCode = FormatField(pRow.Item(SentenceDetailFile.MaxConfinementCode), 3).Trim
       'IF LIFE OR DEATH SENTENCE
       If CCISLifeDeathTest = "LIF" OrElse FLPDCode = "LIF" Then
         CCISSentenceCCISCode = "LIFE"
@@ -924,38 +920,38 @@ Public Class bExportCCIS
       '3.1 Sentence Code - The valid values that go here are listed in the CCIS Code Table page 84 in the CCIS User Guide. This field is required and must contain one of the valid values listed in the CCIS Code Table.
 
       'Min Confinement
-      If (Convert.ToInt16(pRow.Item(14)) <> 0 Or Convert.ToInt16(pRow.Item(15)) <> 0 Or Convert.ToInt16(pRow.Item(16)) <> 0) And _
-         Convert.ToInt16(pRow.Item(18)) = 0 And Convert.ToInt16(pRow.Item(19)) = 0 And Convert.ToInt16(pRow.Item(20)) = 0 Then
+      If (Convert.ToInt16(pRow.Item(SentenceDetailFile.MinConfinementYears)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.MinConfinementMonths)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.MinConfinementDays)) <> 0) And _
+         Convert.ToInt16(pRow.Item(SentenceDetailFile.MaxConfinementYears)) = 0 And Convert.ToInt16(pRow.Item(SentenceDetailFile.MaxConfinementMonths)) = 0 And Convert.ToInt16(pRow.Item(SentenceDetailFile.MaxConfinementDays)) = 0 Then
 
 
-        SentenceNumber = ""
+        ConfinementType = ""
         ' iSentenceCount numbers the records written for this one row, starting at 1, and is sent
         ' as the initial sequence number. A row with a maximum term and a probation term yields
         ' sequence numbers 1 and 2.
         iSentenceCount += 1
         If CCISSentenceCCISCode <> "LIFE" And CCISSentenceCCISCode <> "DEATH" Then
           'Sentence Term
-          CCISSentenceCCISCode = FormatField(pRow.Item(14), 2, "L", "0") & FormatField(pRow.Item(15), 2, "L", "0") & FormatField(pRow.Item(16), 2, "L", "0")
+          CCISSentenceCCISCode = FormatField(pRow.Item(SentenceDetailFile.MinConfinementYears), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.MinConfinementMonths), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.MinConfinementDays), 2, "L", "0")
         End If
 
         oStr = New StringBuilder
-        oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.RecordType), 2).Trim & "|")
         oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-        oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-        oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-        oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-        oStr.Append(FormatField(pRow.Item(8), 15).Trim & "|") 'Defendent Sent.such.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CountyCode), 2).Trim & "|") 'County No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CourtSequenceNumber), 15).Trim & "|") 'Defendent Sent.such.
         oStr.Append(FormatField(iSentenceCount.ToString, 15).Trim & "|") 'initial seq. number.
-        oStr.Append(FormatField(pRow.Item(9), 1).Trim & "|") 'Sentence Status.
-        oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'Sent. imposed date.
-        oStr.Append(FormatField(pRow.Item(11), 10).Trim & "|") 'Sent. effective date.
-        oStr.Append(FormatField(SentenceNumber, 2).Trim & "|") 'Confinement type.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceStatus), 1).Trim & "|") 'Sentence Status.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceImposedDate), 10).Trim & "|") 'Sent. imposed date.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceEffectiveDate), 10).Trim & "|") 'Sent. effective date.
+        oStr.Append(FormatField(ConfinementType, 2).Trim & "|") 'Confinement type.
         oStr.Append(FormatField(CCISSentenceCCISCode, 6).Trim & "|") 'Minimum confinement
         ' The minimum, maximum and life or death records send column 12, the confinement type code
         ' column, in the slot where the later blocks send a fixed "N".
-        oStr.Append(FormatField(pRow.Item(12), 1).Trim & "|") 'Max confinement
-        oStr.Append(FormatField(pRow.Item(47), 30).Trim & "|") 'Judge Name
-        oStr.Append(FormatField(pRow.Item(49), 30).Trim & "|") 'Division
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ConfinementTypeCode), 1).Trim & "|") 'Max confinement
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.JudgeName), 30).Trim & "|") 'Judge Name
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.Division), 30).Trim & "|") 'Division
         oStr.Append(Chr(10))
 
         msRecord = oStr.ToString
@@ -964,32 +960,32 @@ Public Class bExportCCIS
       End If
 
       'Max Confinement
-      If Convert.ToInt16(pRow.Item(18)) <> 0 Or Convert.ToInt16(pRow.Item(19)) <> 0 Or Convert.ToInt16(pRow.Item(20)) <> 0 Then
+      If Convert.ToInt16(pRow.Item(SentenceDetailFile.MaxConfinementYears)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.MaxConfinementMonths)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.MaxConfinementDays)) <> 0 Then
 
 
-        SentenceNumber = ""
+        ConfinementType = ""
         iSentenceCount += 1
         If CCISSentenceCCISCode <> "LIFE" And CCISSentenceCCISCode <> "DEATH" Then
           'Sentence Term
-          CCISSentenceCCISCode = FormatField(pRow.Item(18), 2, "L", "0") & FormatField(pRow.Item(19), 2, "L", "0") & FormatField(pRow.Item(20), 2, "L", "0")
+          CCISSentenceCCISCode = FormatField(pRow.Item(SentenceDetailFile.MaxConfinementYears), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.MaxConfinementMonths), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.MaxConfinementDays), 2, "L", "0")
         End If
 
         oStr = New StringBuilder
-        oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.RecordType), 2).Trim & "|")
         oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-        oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-        oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-        oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-        oStr.Append(FormatField(pRow.Item(8), 15).Trim & "|") 'Defendent Sent.such.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CountyCode), 2).Trim & "|") 'County No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CourtSequenceNumber), 15).Trim & "|") 'Defendent Sent.such.
         oStr.Append(FormatField(iSentenceCount.ToString, 15).Trim & "|") 'initial seq. number.
-        oStr.Append(FormatField(pRow.Item(9), 1).Trim & "|") 'Sentence Status.
-        oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'Sent. imposed date.
-        oStr.Append(FormatField(pRow.Item(11), 10).Trim & "|") 'Sent. effective date.
-        oStr.Append(FormatField(SentenceNumber, 2).Trim & "|") 'Confinement type.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceStatus), 1).Trim & "|") 'Sentence Status.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceImposedDate), 10).Trim & "|") 'Sent. imposed date.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceEffectiveDate), 10).Trim & "|") 'Sent. effective date.
+        oStr.Append(FormatField(ConfinementType, 2).Trim & "|") 'Confinement type.
         oStr.Append(FormatField(CCISSentenceCCISCode, 6).Trim & "|") 'Minimum confinement
-        oStr.Append(FormatField(pRow.Item(12), 1).Trim & "|") 'Max confinement
-        oStr.Append(FormatField(pRow.Item(47), 30).Trim & "|") 'Judge Name
-        oStr.Append(FormatField(pRow.Item(49), 30).Trim & "|") 'Division
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ConfinementTypeCode), 1).Trim & "|") 'Max confinement
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.JudgeName), 30).Trim & "|") 'Judge Name
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.Division), 30).Trim & "|") 'Division
         oStr.Append(Chr(10))
 
         msRecord = oStr.ToString
@@ -999,29 +995,29 @@ Public Class bExportCCIS
 
       'Life or Death sentence without max confinement time
 
-            If Convert.ToInt16(pRow.Item(18)) = 0 AndAlso Convert.ToInt16(pRow.Item(19)) = 0 AndAlso Convert.ToInt16(pRow.Item(20)) = 0 Then
+            If Convert.ToInt16(pRow.Item(SentenceDetailFile.MaxConfinementYears)) = 0 AndAlso Convert.ToInt16(pRow.Item(SentenceDetailFile.MaxConfinementMonths)) = 0 AndAlso Convert.ToInt16(pRow.Item(SentenceDetailFile.MaxConfinementDays)) = 0 Then
                 If CCISSentenceCCISCode = "LIFE" OrElse CCISSentenceCCISCode = "DEATH" Then
 
 
-                    SentenceNumber = ""
+                    ConfinementType = ""
                     iSentenceCount += 1
 
                     oStr = New StringBuilder
-                    oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+                    oStr.Append(FormatField(pRow.Item(SentenceDetailFile.RecordType), 2).Trim & "|")
                     oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-                    oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-                    oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-                    oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-                    oStr.Append(FormatField(pRow.Item(8), 15).Trim & "|") 'Defendent Sent.such.
+                    oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CountyCode), 2).Trim & "|") 'County No.
+                    oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+                    oStr.Append(FormatField(pRow.Item(SentenceDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+                    oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CourtSequenceNumber), 15).Trim & "|") 'Defendent Sent.such.
                     oStr.Append(FormatField(iSentenceCount.ToString, 15).Trim & "|") 'initial seq. number.
-                    oStr.Append(FormatField(pRow.Item(9), 1).Trim & "|") 'Sentence Status.
-                    oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'Sent. imposed date.
-                    oStr.Append(FormatField(pRow.Item(11), 10).Trim & "|") 'Sent. effective date.
-                    oStr.Append(FormatField(SentenceNumber, 2).Trim & "|") 'Confinement type.
+                    oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceStatus), 1).Trim & "|") 'Sentence Status.
+                    oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceImposedDate), 10).Trim & "|") 'Sent. imposed date.
+                    oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceEffectiveDate), 10).Trim & "|") 'Sent. effective date.
+                    oStr.Append(FormatField(ConfinementType, 2).Trim & "|") 'Confinement type.
                     oStr.Append(FormatField(CCISSentenceCCISCode, 6).Trim & "|") 'Minimum confinement
-                    oStr.Append(FormatField(pRow.Item(12), 1).Trim & "|") 'Max confinement
-                    oStr.Append(FormatField(pRow.Item(47), 30).Trim & "|") 'Judge Name
-                    oStr.Append(FormatField(pRow.Item(49), 30).Trim & "|") 'Division
+                    oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ConfinementTypeCode), 1).Trim & "|") 'Max confinement
+                    oStr.Append(FormatField(pRow.Item(SentenceDetailFile.JudgeName), 30).Trim & "|") 'Judge Name
+                    oStr.Append(FormatField(pRow.Item(SentenceDetailFile.Division), 30).Trim & "|") 'Division
                     oStr.Append(Chr(10))
 
                     msRecord = oStr.ToString
@@ -1031,36 +1027,36 @@ Public Class bExportCCIS
             End If
 
             'Probation Length
-            If Convert.ToInt16(pRow.Item(29)) <> 0 Or Convert.ToInt16(pRow.Item(30)) <> 0 Or Convert.ToInt16(pRow.Item(31)) <> 0 Then
+            If Convert.ToInt16(pRow.Item(SentenceDetailFile.ProbationLengthYears)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.ProbationLengthMonths)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.ProbationLengthDays)) <> 0 Then
 
                 ' Probation records carry confinement type "01". The later blocks use "02" for
                 ' community control, "25" for suspended, "26" for both license restricted and
                 ' license suspended, "27" for credit time served and "28" for money imposed. The
                 ' minimum, maximum, life or death and drug trafficking records leave the type
                 ' empty.
-                SentenceNumber = "01"
+                ConfinementType = "01"
         iSentenceCount += 1
         If CCISSentenceCCISCode <> "LIFE" And CCISSentenceCCISCode <> "DEATH" Then
           'Sentence Term
-          CCISSentenceCCISCode = FormatField(pRow.Item(29), 2, "L", "0") & FormatField(pRow.Item(30), 2, "L", "0") & FormatField(pRow.Item(31), 2, "L", "0")
+          CCISSentenceCCISCode = FormatField(pRow.Item(SentenceDetailFile.ProbationLengthYears), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.ProbationLengthMonths), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.ProbationLengthDays), 2, "L", "0")
         End If
 
         oStr = New StringBuilder
-        oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.RecordType), 2).Trim & "|")
         oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-        oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-        oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-        oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-        oStr.Append(FormatField(pRow.Item(8), 15).Trim & "|") 'Defendent Sent.such.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CountyCode), 2).Trim & "|") 'County No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CourtSequenceNumber), 15).Trim & "|") 'Defendent Sent.such.
         oStr.Append(FormatField(iSentenceCount.ToString, 15).Trim & "|") 'initial seq. number.
-        oStr.Append(FormatField(pRow.Item(9), 1).Trim & "|") 'Sentence Status.
-        oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'Sent. imposed date.
-        oStr.Append(FormatField(pRow.Item(11), 10).Trim & "|") 'Sent. effective date.
-        oStr.Append(FormatField(SentenceNumber, 2).Trim & "|") 'Confinement type.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceStatus), 1).Trim & "|") 'Sentence Status.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceImposedDate), 10).Trim & "|") 'Sent. imposed date.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceEffectiveDate), 10).Trim & "|") 'Sent. effective date.
+        oStr.Append(FormatField(ConfinementType, 2).Trim & "|") 'Confinement type.
         oStr.Append(FormatField(CCISSentenceCCISCode, 6).Trim & "|") 'Minimum confinement
         oStr.Append(FormatField("N", 1).Trim & "|") '"Y" only if Prisoner program.  Else "N"
-        oStr.Append(FormatField(pRow.Item(47), 30).Trim & "|") 'Judge Name
-        oStr.Append(FormatField(pRow.Item(49), 30).Trim & "|") 'Division
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.JudgeName), 30).Trim & "|") 'Judge Name
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.Division), 30).Trim & "|") 'Division
         oStr.Append(Chr(10))
 
         msRecord = oStr.ToString
@@ -1069,29 +1065,29 @@ Public Class bExportCCIS
       End If
 
       'Community Control
-      If Convert.ToInt16(pRow.Item(32)) <> 0 Or Convert.ToInt16(pRow.Item(33)) <> 0 Or Convert.ToInt16(pRow.Item(34)) <> 0 Then
-        SentenceNumber = "02"
+      If Convert.ToInt16(pRow.Item(SentenceDetailFile.CommunityControlYears)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.CommunityControlMonths)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.CommunityControlDays)) <> 0 Then
+        ConfinementType = "02"
         iSentenceCount += 1
         ' From here on, the code is set from the term columns whatever its previous value, so a
         ' LIFE or DEATH sentence still reports these terms as digits.
-        CCISSentenceCCISCode = FormatField(pRow.Item(32), 2, "L", "0") & FormatField(pRow.Item(33), 2, "L", "0") & FormatField(pRow.Item(34), 2, "L", "0")
+        CCISSentenceCCISCode = FormatField(pRow.Item(SentenceDetailFile.CommunityControlYears), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.CommunityControlMonths), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.CommunityControlDays), 2, "L", "0")
 
         oStr = New StringBuilder
-        oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.RecordType), 2).Trim & "|")
         oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-        oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-        oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-        oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-        oStr.Append(FormatField(pRow.Item(8), 15).Trim & "|") 'Defendent Sent.such.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CountyCode), 2).Trim & "|") 'County No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CourtSequenceNumber), 15).Trim & "|") 'Defendent Sent.such.
         oStr.Append(FormatField(iSentenceCount.ToString, 15).Trim & "|") 'initial seq. number.
-        oStr.Append(FormatField(pRow.Item(9), 1).Trim & "|") 'Sentence Status.
-        oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'Sent. imposed date.
-        oStr.Append(FormatField(pRow.Item(11), 10).Trim & "|") 'Sent. effective date.
-        oStr.Append(FormatField(SentenceNumber, 2).Trim & "|") 'Confinement type.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceStatus), 1).Trim & "|") 'Sentence Status.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceImposedDate), 10).Trim & "|") 'Sent. imposed date.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceEffectiveDate), 10).Trim & "|") 'Sent. effective date.
+        oStr.Append(FormatField(ConfinementType, 2).Trim & "|") 'Confinement type.
         oStr.Append(FormatField(CCISSentenceCCISCode, 6).Trim & "|") 'Minimum confinement
         oStr.Append(FormatField("N", 1).Trim & "|") '"Y" only if Prisoner program.  Else "N"
-        oStr.Append(FormatField(pRow.Item(47), 30).Trim & "|") 'Judge Name
-        oStr.Append(FormatField(pRow.Item(49), 30).Trim & "|") 'Division
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.JudgeName), 30).Trim & "|") 'Judge Name
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.Division), 30).Trim & "|") 'Division
         oStr.Append(Chr(10))
 
         msRecord = oStr.ToString
@@ -1100,27 +1096,27 @@ Public Class bExportCCIS
       End If
 
       'Suspended Confinement
-      If Convert.ToInt16(pRow.Item(21)) <> 0 Or Convert.ToInt16(pRow.Item(22)) <> 0 Or Convert.ToInt16(pRow.Item(23)) <> 0 Then
-        SentenceNumber = "25"
+      If Convert.ToInt16(pRow.Item(SentenceDetailFile.SuspendConfinementYears)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.SuspendConfinementMonths)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.SuspendConfinementDays)) <> 0 Then
+        ConfinementType = "25"
         iSentenceCount += 1
-        CCISSentenceCCISCode = FormatField(pRow.Item(21), 2, "L", "0") & FormatField(pRow.Item(22), 2, "L", "0") & FormatField(pRow.Item(23), 2, "L", "0")
+        CCISSentenceCCISCode = FormatField(pRow.Item(SentenceDetailFile.SuspendConfinementYears), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.SuspendConfinementMonths), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.SuspendConfinementDays), 2, "L", "0")
 
         oStr = New StringBuilder
-        oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.RecordType), 2).Trim & "|")
         oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-        oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-        oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-        oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-        oStr.Append(FormatField(pRow.Item(8), 15).Trim & "|") 'Defendent Sent.such.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CountyCode), 2).Trim & "|") 'County No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CourtSequenceNumber), 15).Trim & "|") 'Defendent Sent.such.
         oStr.Append(FormatField(iSentenceCount.ToString, 15).Trim & "|") 'initial seq. number.
-        oStr.Append(FormatField(pRow.Item(9), 1).Trim & "|") 'Sentence Status.
-        oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'Sent. imposed date.
-        oStr.Append(FormatField(pRow.Item(11), 10).Trim & "|") 'Sent. effective date.
-        oStr.Append(FormatField(SentenceNumber, 2).Trim & "|") 'Confinement type.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceStatus), 1).Trim & "|") 'Sentence Status.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceImposedDate), 10).Trim & "|") 'Sent. imposed date.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceEffectiveDate), 10).Trim & "|") 'Sent. effective date.
+        oStr.Append(FormatField(ConfinementType, 2).Trim & "|") 'Confinement type.
         oStr.Append(FormatField(CCISSentenceCCISCode, 6).Trim & "|") 'Minimum confinement
         oStr.Append(FormatField("N", 1).Trim & "|") '"Y" only if Prisoner program.  Else "N"
-        oStr.Append(FormatField(pRow.Item(47), 30).Trim & "|") 'Judge Name
-        oStr.Append(FormatField(pRow.Item(49), 30).Trim & "|") 'Division
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.JudgeName), 30).Trim & "|") 'Judge Name
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.Division), 30).Trim & "|") 'Division
         oStr.Append(Chr(10))
 
         msRecord = oStr.ToString
@@ -1129,27 +1125,27 @@ Public Class bExportCCIS
       End If
 
       'License Restricted
-      If Convert.ToInt16(pRow.Item(44)) <> 0 Or Convert.ToInt16(pRow.Item(45)) <> 0 Or Convert.ToInt16(pRow.Item(46)) <> 0 Then
-        SentenceNumber = "26"
+      If Convert.ToInt16(pRow.Item(SentenceDetailFile.LicenseRestrictedYears)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.LicenseRestrictedMonths)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.LicenseRestrictedDays)) <> 0 Then
+        ConfinementType = "26"
         iSentenceCount += 1
-        CCISSentenceCCISCode = FormatField(pRow.Item(44), 2, "L", "0") & FormatField(pRow.Item(45), 2, "L", "0") & FormatField(pRow.Item(46), 2, "L", "0")
+        CCISSentenceCCISCode = FormatField(pRow.Item(SentenceDetailFile.LicenseRestrictedYears), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.LicenseRestrictedMonths), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.LicenseRestrictedDays), 2, "L", "0")
 
         oStr = New StringBuilder
-        oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.RecordType), 2).Trim & "|")
         oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-        oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-        oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-        oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-        oStr.Append(FormatField(pRow.Item(8), 15).Trim & "|") 'Defendent Sent.such.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CountyCode), 2).Trim & "|") 'County No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CourtSequenceNumber), 15).Trim & "|") 'Defendent Sent.such.
         oStr.Append(FormatField(iSentenceCount.ToString, 15).Trim & "|") 'initial seq. number.
-        oStr.Append(FormatField(pRow.Item(9), 1).Trim & "|") 'Sentence Status.
-        oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'Sent. imposed date.
-        oStr.Append(FormatField(pRow.Item(11), 10).Trim & "|") 'Sent. effective date.
-        oStr.Append(FormatField(SentenceNumber, 2).Trim & "|") 'Confinement type.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceStatus), 1).Trim & "|") 'Sentence Status.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceImposedDate), 10).Trim & "|") 'Sent. imposed date.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceEffectiveDate), 10).Trim & "|") 'Sent. effective date.
+        oStr.Append(FormatField(ConfinementType, 2).Trim & "|") 'Confinement type.
         oStr.Append(FormatField(CCISSentenceCCISCode, 6).Trim & "|") 'Minimum confinement
         oStr.Append(FormatField("N", 1).Trim & "|") '"Y" only if Prisoner program.  Else "N"
-        oStr.Append(FormatField(pRow.Item(47), 30).Trim & "|") 'Judge Name
-        oStr.Append(FormatField(pRow.Item(49), 30).Trim & "|") 'Division
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.JudgeName), 30).Trim & "|") 'Judge Name
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.Division), 30).Trim & "|") 'Division
         oStr.Append(Chr(10))
 
         msRecord = oStr.ToString
@@ -1158,27 +1154,27 @@ Public Class bExportCCIS
       End If
 
       'License Suspended
-      If Convert.ToInt16(pRow.Item(36)) <> 0 Or Convert.ToInt16(pRow.Item(37)) <> 0 Or Convert.ToInt16(pRow.Item(38)) <> 0 Then
-        SentenceNumber = "26"
+      If Convert.ToInt16(pRow.Item(SentenceDetailFile.LicenseSuspendedYears)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.LicenseSuspendedMonths)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.LicenseSuspendedDays)) <> 0 Then
+        ConfinementType = "26"
         iSentenceCount += 1
-        CCISSentenceCCISCode = FormatField(pRow.Item(36), 2, "L", "0") & FormatField(pRow.Item(37), 2, "L", "0") & FormatField(pRow.Item(38), 2, "L", "0")
+        CCISSentenceCCISCode = FormatField(pRow.Item(SentenceDetailFile.LicenseSuspendedYears), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.LicenseSuspendedMonths), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.LicenseSuspendedDays), 2, "L", "0")
 
         oStr = New StringBuilder
-        oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.RecordType), 2).Trim & "|")
         oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-        oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-        oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-        oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-        oStr.Append(FormatField(pRow.Item(8), 15).Trim & "|") 'Defendent Sent.such.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CountyCode), 2).Trim & "|") 'County No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CourtSequenceNumber), 15).Trim & "|") 'Defendent Sent.such.
         oStr.Append(FormatField(iSentenceCount.ToString, 15).Trim & "|") 'initial seq. number.
-        oStr.Append(FormatField(pRow.Item(9), 1).Trim & "|") 'Sentence Status.
-        oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'Sent. imposed date.
-        oStr.Append(FormatField(pRow.Item(11), 10).Trim & "|") 'Sent. effective date.
-        oStr.Append(FormatField(SentenceNumber, 2).Trim & "|") 'Confinement type.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceStatus), 1).Trim & "|") 'Sentence Status.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceImposedDate), 10).Trim & "|") 'Sent. imposed date.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceEffectiveDate), 10).Trim & "|") 'Sent. effective date.
+        oStr.Append(FormatField(ConfinementType, 2).Trim & "|") 'Confinement type.
         oStr.Append(FormatField(CCISSentenceCCISCode, 6).Trim & "|") 'Minimum confinement
         oStr.Append(FormatField("N", 1).Trim & "|") '"Y" only if Prisoner program.  Else "N"
-        oStr.Append(FormatField(pRow.Item(47), 30).Trim & "|") 'Judge Name
-        oStr.Append(FormatField(pRow.Item(49), 30).Trim & "|") 'Division
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.JudgeName), 30).Trim & "|") 'Judge Name
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.Division), 30).Trim & "|") 'Division
         oStr.Append(Chr(10))
 
         msRecord = oStr.ToString
@@ -1187,27 +1183,27 @@ Public Class bExportCCIS
       End If
 
       'Credit Time Served
-      If Convert.ToInt16(pRow.Item(24)) <> 0 Or Convert.ToInt16(pRow.Item(25)) <> 0 Or Convert.ToInt16(pRow.Item(26)) <> 0 Then
-        SentenceNumber = "27"
+      If Convert.ToInt16(pRow.Item(SentenceDetailFile.CreditTimeServedYears)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.CreditTimeServedMonths)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.CreditTimeServedDays)) <> 0 Then
+        ConfinementType = "27"
         iSentenceCount += 1
-        CCISSentenceCCISCode = FormatField(pRow.Item(24), 2, "L", "0") & FormatField(pRow.Item(25), 2, "L", "0") & FormatField(pRow.Item(26), 2, "L", "0")
+        CCISSentenceCCISCode = FormatField(pRow.Item(SentenceDetailFile.CreditTimeServedYears), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.CreditTimeServedMonths), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.CreditTimeServedDays), 2, "L", "0")
 
         oStr = New StringBuilder
-        oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.RecordType), 2).Trim & "|")
         oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-        oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-        oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-        oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-        oStr.Append(FormatField(pRow.Item(8), 15).Trim & "|") 'Defendent Sent.such.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CountyCode), 2).Trim & "|") 'County No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CourtSequenceNumber), 15).Trim & "|") 'Defendent Sent.such.
         oStr.Append(FormatField(iSentenceCount.ToString, 15).Trim & "|") 'initial seq. number.
-        oStr.Append(FormatField(pRow.Item(9), 1).Trim & "|") 'Sentence Status.
-        oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'Sent. imposed date.
-        oStr.Append(FormatField(pRow.Item(11), 10).Trim & "|") 'Sent. effective date.
-        oStr.Append(FormatField(SentenceNumber, 2).Trim & "|") 'Confinement type.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceStatus), 1).Trim & "|") 'Sentence Status.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceImposedDate), 10).Trim & "|") 'Sent. imposed date.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceEffectiveDate), 10).Trim & "|") 'Sent. effective date.
+        oStr.Append(FormatField(ConfinementType, 2).Trim & "|") 'Confinement type.
         oStr.Append(FormatField(CCISSentenceCCISCode, 6).Trim & "|") 'Minimum confinement
         oStr.Append(FormatField("N", 1).Trim & "|") '"Y" only if Prisoner program.  Else "N"
-        oStr.Append(FormatField(pRow.Item(47), 30).Trim & "|") 'Judge Name
-        oStr.Append(FormatField(pRow.Item(49), 30).Trim & "|") 'Division
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.JudgeName), 30).Trim & "|") 'Judge Name
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.Division), 30).Trim & "|") 'Division
         oStr.Append(Chr(10))
 
         msRecord = oStr.ToString
@@ -1216,27 +1212,27 @@ Public Class bExportCCIS
       End If
 
       'Money Imposed
-      If pRow.Table.Columns.Count > 48 AndAlso CDec(pRow.Item(48)) > 0 Then
-        SentenceNumber = "28"
+      If pRow.Table.Columns.Count > SentenceDetailFile.MoneyImposed AndAlso CDec(pRow.Item(SentenceDetailFile.MoneyImposed)) > 0 Then
+        ConfinementType = "28"
         iSentenceCount += 1
         CCISSentenceCCISCode = ""
 
         oStr = New StringBuilder
-        oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.RecordType), 2).Trim & "|")
         oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-        oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-        oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-        oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-        oStr.Append(FormatField(pRow.Item(8), 15).Trim & "|") 'Defendent Sent.such.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CountyCode), 2).Trim & "|") 'County No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CourtSequenceNumber), 15).Trim & "|") 'Defendent Sent.such.
         oStr.Append(FormatField(iSentenceCount.ToString, 15).Trim & "|") 'initial seq. number.
-        oStr.Append(FormatField(pRow.Item(9), 1).Trim & "|") 'Sentence Status.
-        oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'Sent. imposed date.
-        oStr.Append(FormatField(pRow.Item(11), 10).Trim & "|") 'Sent. effective date.
-        oStr.Append(FormatField(SentenceNumber, 2).Trim & "|") 'Confinement type.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceStatus), 1).Trim & "|") 'Sentence Status.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceImposedDate), 10).Trim & "|") 'Sent. imposed date.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceEffectiveDate), 10).Trim & "|") 'Sent. effective date.
+        oStr.Append(FormatField(ConfinementType, 2).Trim & "|") 'Confinement type.
         oStr.Append(FormatField(CCISSentenceCCISCode, 6).Trim & "|") 'Minimum confinement
         oStr.Append(FormatField("N", 1).Trim & "|") '"Y" only if Prisoner program.  Else "N"
-        oStr.Append(FormatField(pRow.Item(47), 30).Trim & "|") 'Judge Name
-        oStr.Append(FormatField(pRow.Item(49), 30).Trim & "|") 'Division
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.JudgeName), 30).Trim & "|") 'Judge Name
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.Division), 30).Trim & "|") 'Division
         oStr.Append(Chr(10))
 
         msRecord = oStr.ToString
@@ -1245,27 +1241,27 @@ Public Class bExportCCIS
       End If
 
       'Drug Trafficking Term
-      If Convert.ToInt16(pRow.Item(39)) <> 0 Or Convert.ToInt16(pRow.Item(40)) <> 0 Or Convert.ToInt16(pRow.Item(41)) <> 0 Then
-        SentenceNumber = ""
+      If Convert.ToInt16(pRow.Item(SentenceDetailFile.DrugTraffickingTermYears)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.DrugTraffickingTermMonths)) <> 0 Or Convert.ToInt16(pRow.Item(SentenceDetailFile.DrugTraffickingTermDays)) <> 0 Then
+        ConfinementType = ""
         iSentenceCount += 1
-        CCISSentenceCCISCode = FormatField(pRow.Item(39), 2, "L", "0") & FormatField(pRow.Item(40), 2, "L", "0") & FormatField(pRow.Item(41), 2, "L", "0")
+        CCISSentenceCCISCode = FormatField(pRow.Item(SentenceDetailFile.DrugTraffickingTermYears), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.DrugTraffickingTermMonths), 2, "L", "0") & FormatField(pRow.Item(SentenceDetailFile.DrugTraffickingTermDays), 2, "L", "0")
 
         oStr = New StringBuilder
-        oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.RecordType), 2).Trim & "|")
         oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-        oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-        oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-        oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-        oStr.Append(FormatField(pRow.Item(8), 15).Trim & "|") 'Defendent Sent.such.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CountyCode), 2).Trim & "|") 'County No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.CourtSequenceNumber), 15).Trim & "|") 'Defendent Sent.such.
         oStr.Append(FormatField(iSentenceCount.ToString, 15).Trim & "|") 'initial seq. number.
-        oStr.Append(FormatField(pRow.Item(9), 1).Trim & "|") 'Sentence Status.
-        oStr.Append(FormatField(pRow.Item(10), 10).Trim & "|") 'Sent. imposed date.
-        oStr.Append(FormatField(pRow.Item(11), 10).Trim & "|") 'Sent. effective date.
-        oStr.Append(FormatField(SentenceNumber, 2).Trim & "|") 'Confinement type.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceStatus), 1).Trim & "|") 'Sentence Status.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceImposedDate), 10).Trim & "|") 'Sent. imposed date.
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.SentenceEffectiveDate), 10).Trim & "|") 'Sent. effective date.
+        oStr.Append(FormatField(ConfinementType, 2).Trim & "|") 'Confinement type.
         oStr.Append(FormatField(CCISSentenceCCISCode, 6).Trim & "|") 'Minimum confinement
-        oStr.Append(FormatField(pRow.Item(12), 1).Trim & "|") 'Max confinement
-        oStr.Append(FormatField(pRow.Item(47), 30).Trim & "|") 'Judge Name
-        oStr.Append(FormatField(pRow.Item(49), 30).Trim & "|") 'Division
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.ConfinementTypeCode), 1).Trim & "|") 'Max confinement
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.JudgeName), 30).Trim & "|") 'Judge Name
+        oStr.Append(FormatField(pRow.Item(SentenceDetailFile.Division), 30).Trim & "|") 'Division
         oStr.Append(Chr(10))
 
         msRecord = oStr.ToString
@@ -1284,15 +1280,15 @@ Public Class bExportCCIS
   Protected Function ExportCCISOBTSAuditFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(OBTSFile.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 15).Trim & "|") 'Person Id No
-      oStr.Append(FormatField(pRow.Item(6), 15).Trim & "|") 'Charge Seq No
-      oStr.Append(FormatField(pRow.Item(7), 8).Trim & "|") 'SID
-      oStr.Append(FormatField(pRow.Item(8), 10).Trim & "|") 'OBTS
+      oStr.Append(FormatField(pRow.Item(OBTSFile.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(OBTSFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(OBTSFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(OBTSFile.PIN), 15).Trim & "|") 'Person Id No
+      oStr.Append(FormatField(pRow.Item(OBTSFile.ChargeSequenceNumber), 15).Trim & "|") 'Charge Seq No
+      oStr.Append(FormatField(pRow.Item(OBTSFile.SID), 8).Trim & "|") 'SID
+      oStr.Append(FormatField(pRow.Item(OBTSFile.OBTSNumber), 10).Trim & "|") 'OBTS
       oStr.Append(Chr(10))
 
       msRecord = oStr.ToString
@@ -1309,17 +1305,17 @@ Public Class bExportCCIS
   Protected Function ExportCCISJudgeHistoryFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(JudgeHistoryFile.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 15).Trim & "|") 'Person Id No
-      oStr.Append(FormatField(pRow.Item(6), 30).Trim & "|") 'Judge Name
-      oStr.Append(FormatField(pRow.Item(7), 2).Trim & "|") 'Judge type
-      oStr.Append(FormatField(pRow.Item(8), 10).Trim & "|") 'Assign date
-      oStr.Append(FormatField(pRow.Item(9), 10).Trim & "|") 'Close date
-      oStr.Append(FormatField(pRow.Item(10), 8).Trim & "|") 'FLBar Id
+      oStr.Append(FormatField(pRow.Item(JudgeHistoryFile.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(JudgeHistoryFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(JudgeHistoryFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(JudgeHistoryFile.PIN), 15).Trim & "|") 'Person Id No
+      oStr.Append(FormatField(pRow.Item(JudgeHistoryFile.JudgeName), 30).Trim & "|") 'Judge Name
+      oStr.Append(FormatField(pRow.Item(JudgeHistoryFile.JudgeType), 2).Trim & "|") 'Judge type
+      oStr.Append(FormatField(pRow.Item(JudgeHistoryFile.AssignDate), 10).Trim & "|") 'Assign date
+      oStr.Append(FormatField(pRow.Item(JudgeHistoryFile.WithdrawDate), 10).Trim & "|") 'Close date
+      oStr.Append(FormatField(pRow.Item(JudgeHistoryFile.FLBarID), 8).Trim & "|") 'FLBar Id
       oStr.Append(Chr(10))
 
       msRecord = oStr.ToString
@@ -1336,19 +1332,19 @@ Public Class bExportCCIS
   Protected Function ExportCCISActionCauseFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(ActionCauseFile.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 20).Trim & "|") 'Uniform Case No.
-      oStr.Append(FormatField(pRow.Item(5), 15).Trim & "|") 'Filing Id
-      oStr.Append(FormatField(pRow.Item(6), 10).Trim & "|") 'Filing date
-      oStr.Append(FormatField(pRow.Item(7), 255).Trim & "|") 'Filing desc
-      oStr.Append(FormatField(pRow.Item(8), 10).Trim & "|") 'filing type
-      oStr.Append(FormatField(pRow.Item(9), 3).Trim & "|") 'SRS Category
-      oStr.Append(FormatField(pRow.Item(10), 1).Trim & "|") 'Active
-      oStr.Append(FormatField(pRow.Item(11), 1).Trim & "|") 'Contested
-      oStr.Append(FormatField(pRow.Item(12), 10).Trim & "|") 'JudgementDate
+      oStr.Append(FormatField(pRow.Item(ActionCauseFile.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(ActionCauseFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(ActionCauseFile.UniformCaseNumber), 20).Trim & "|") 'Uniform Case No.
+      oStr.Append(FormatField(pRow.Item(ActionCauseFile.FilingID), 15).Trim & "|") 'Filing Id
+      oStr.Append(FormatField(pRow.Item(ActionCauseFile.FilingDate), 10).Trim & "|") 'Filing date
+      oStr.Append(FormatField(pRow.Item(ActionCauseFile.FilingDescription), 255).Trim & "|") 'Filing desc
+      oStr.Append(FormatField(pRow.Item(ActionCauseFile.FilingType), 10).Trim & "|") 'filing type
+      oStr.Append(FormatField(pRow.Item(ActionCauseFile.SRSCategory), 3).Trim & "|") 'SRS Category
+      oStr.Append(FormatField(pRow.Item(ActionCauseFile.Active), 1).Trim & "|") 'Active
+      oStr.Append(FormatField(pRow.Item(ActionCauseFile.Contested), 1).Trim & "|") 'Contested
+      oStr.Append(FormatField(pRow.Item(ActionCauseFile.JudgmentDate), 10).Trim & "|") 'JudgementDate
       oStr.Append(Chr(10))
       msRecord = oStr.ToString
       WriteRecord(True)
@@ -1364,14 +1360,14 @@ Public Class bExportCCIS
   Protected Function ExportCCISJudgeFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(JudgeFile.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 30).Trim & "|") 'judgeName
-      oStr.Append(FormatField(pRow.Item(5), 30).Trim & "|") 'Personee Id No
-      oStr.Append(FormatField(pRow.Item(6), 30).Trim & "|") 'Division
-      oStr.Append(FormatField(pRow.Item(7), 2).Trim & "|") 'Judge type
+      oStr.Append(FormatField(pRow.Item(JudgeFile.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(JudgeFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(JudgeFile.JudgeName), 30).Trim & "|") 'judgeName
+      oStr.Append(FormatField(pRow.Item(JudgeFile.CCISJudgeNameFormat), 30).Trim & "|") 'Personee Id No
+      oStr.Append(FormatField(pRow.Item(JudgeFile.Division), 30).Trim & "|") 'Division
+      oStr.Append(FormatField(pRow.Item(JudgeFile.JudgeType), 2).Trim & "|") 'Judge type
       oStr.Append(Chr(10))
       msRecord = oStr.ToString
       WriteRecord(True)
@@ -1387,13 +1383,13 @@ Public Class bExportCCIS
   Protected Function ExportCCISDocketMapFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(DocketMapFile.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 10).Trim & "|") 'Docket code Id
-      oStr.Append(FormatField(pRow.Item(5), 3).Trim & "|") 'Std docket code
-      oStr.Append(FormatField(pRow.Item(6), 100).Trim & "|") 'Std docket desc
+      oStr.Append(FormatField(pRow.Item(DocketMapFile.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(DocketMapFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(DocketMapFile.DocketCodeIdentifier), 10).Trim & "|") 'Docket code Id
+      oStr.Append(FormatField(pRow.Item(DocketMapFile.StandardDocketCode), 3).Trim & "|") 'Std docket code
+      oStr.Append(FormatField(pRow.Item(DocketMapFile.StandardDocketDescription), 100).Trim & "|") 'Std docket desc
       oStr.Append(Chr(10))
       msRecord = oStr.ToString
       WriteRecord(True)
@@ -1409,13 +1405,13 @@ Public Class bExportCCIS
   Protected Function ExportCCISCourtEventMapFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 2).Trim & "|")
+      oStr.Append(FormatField(pRow.Item(EventMapFile.RecordType), 2).Trim & "|")
       oStr.Append(FormatField(GetUpdateType(iUpdateType), 1).Trim & "|")
-      oStr.Append(FormatField(pRow.Item(2), 2).Trim & "|") 'County No.
-      oStr.Append(FormatField(pRow.Item(3), 2).Trim & "|") 'Application System ID
-      oStr.Append(FormatField(pRow.Item(4), 40).Trim & "|") 'Court event
-      oStr.Append(FormatField(pRow.Item(5), 3).Trim & "|") 'Std event code
-      oStr.Append(FormatField(pRow.Item(6), 50).Trim & "|") 'Std event desc
+      oStr.Append(FormatField(pRow.Item(EventMapFile.CountyCode), 2).Trim & "|") 'County No.
+      oStr.Append(FormatField(pRow.Item(EventMapFile.ApplicationSystemID), 2).Trim & "|") 'Application System ID
+      oStr.Append(FormatField(pRow.Item(EventMapFile.CourtEvent), 40).Trim & "|") 'Court event
+      oStr.Append(FormatField(pRow.Item(EventMapFile.StandardCourtEventCode), 3).Trim & "|") 'Std event code
+      oStr.Append(FormatField(pRow.Item(EventMapFile.StandardCourtEventDescription), 50).Trim & "|") 'Std event desc
       oStr.Append(Chr(10))
       msRecord = oStr.ToString
       WriteRecord(True)
@@ -1442,13 +1438,13 @@ Public Class bExportCCIS
   Protected Function ExportCCISAttorneyFile(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
-      oStr.Append(FormatField(pRow.Item(0), 8).Trim & "|") 'FL Bar ID - 8 char
-      oStr.Append(FormatField(pRow.Item(1), 30).Trim & "|") 'Attorney Name
-      oStr.Append(FormatField(pRow.Item(2), 30).Trim & "|") 'Address 1
-      oStr.Append(FormatField(pRow.Item(3), 30).Trim & "|") 'Address 2
-      oStr.Append(FormatField(pRow.Item(4), 35).Trim & "|") 'City State Zip
-      oStr.Append(FormatField(pRow.Item(5), 30).Trim & "|") 'Type of Lawyer
-      oStr.Append(FormatField(pRow.Item(6), 13).Trim & "|") 'Phone Number
+      oStr.Append(FormatField(pRow.Item(StateBarAttorneyFile.FLBarID), 8).Trim & "|") 'FL Bar ID - 8 char
+      oStr.Append(FormatField(pRow.Item(StateBarAttorneyFile.AttorneyName), 30).Trim & "|") 'Attorney Name
+      oStr.Append(FormatField(pRow.Item(StateBarAttorneyFile.Address1), 30).Trim & "|") 'Address 1
+      oStr.Append(FormatField(pRow.Item(StateBarAttorneyFile.Address2), 30).Trim & "|") 'Address 2
+      oStr.Append(FormatField(pRow.Item(StateBarAttorneyFile.CityStateZip), 35).Trim & "|") 'City State Zip
+      oStr.Append(FormatField(pRow.Item(StateBarAttorneyFile.TypeOfLawyer), 30).Trim & "|") 'Type of Lawyer
+      oStr.Append(FormatField(pRow.Item(StateBarAttorneyFile.TelephoneNumber), 13).Trim & "|") 'Phone Number
       oStr.Append(Chr(10))
       msRecord = oStr.ToString
       WriteRecord(True)
@@ -1956,8 +1952,8 @@ Public Class bExportCCIS
 
 #Region "CCIS Case Name Export Fields"
   ''' <summary>
-  ''' Member ordinals are the column indexes the record writers read by number: NameType is 8, the
-  ''' column tested for a blank name type. Query result columns must keep this order.
+  ''' Member ordinals are the column indexes the record writers read: NameType is 8, the column
+  ''' tested for a blank name type. Query result columns must keep this order.
   ''' </summary>
   Enum CaseNameFile As Integer
     RecordType
