@@ -62,7 +62,7 @@ Public Class bCCIS
 
                         Case "TBLCASEPARTY01", "TBLCASEPARTY"   'the CCIS type for fetching data from audit table
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11001"
+                            ccis.FileType = bExportCCISBase.CCISCaseNameFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -92,7 +92,7 @@ Public Class bCCIS
                         Case "TBLCASEPARTY06" 'the CCIS type for fetching data from audit table
 
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11006"
+                            ccis.FileType = bExportCCISBase.CCISNameTypeFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -114,7 +114,7 @@ Public Class bCCIS
 
                         Case "TBLCASEPARTY08" 'the CCIS type for Attorney Cross Ref
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11008"
+                            ccis.FileType = bExportCCISBase.CCISAttorneyCrossReferenceFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -144,7 +144,7 @@ Public Class bCCIS
 
                         Case "TBLCASEPARTY08A"
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11008"
+                            ccis.FileType = bExportCCISBase.CCISAttorneyCrossReferenceFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -173,7 +173,7 @@ Public Class bCCIS
 
                         Case "TBLCASEPARTY09"   'added for VTCCIS table
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11009"
+                            ccis.FileType = bExportCCISBase.CCISParcelFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -198,7 +198,7 @@ Public Class bCCIS
                         Case "TBLCASE" 'the CCIS type for Case table
 
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11002"
+                            ccis.FileType = bExportCCISBase.CCISCaseDataFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -266,7 +266,7 @@ Public Class bCCIS
                             ' the same Add/Update/Delete branching as the 11002 record above,
                             ' built on a fresh cCCIS object.
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11017"
+                            ccis.FileType = bExportCCISBase.CCISActionCauseFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -321,7 +321,7 @@ Public Class bCCIS
                         Case "TBLCASEDOCKET"  'the CCIS type for fetching key change data from audit table
 
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11002"
+                            ccis.FileType = bExportCCISBase.CCISCaseDataFile
                             ' The 11002 case record is keyed by the docket's parent case:
                             ' SourceTableID holds ParentTableID. It is queued only when the docket
                             ' audit is an insert, never on update or delete.
@@ -345,7 +345,7 @@ Public Class bCCIS
                             ' The docket entry itself is queued as 11005 on any action, after the
                             ' optional case record.
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11005"
+                            ccis.FileType = bExportCCISBase.CCISProgressDocketDetailFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -368,7 +368,7 @@ Public Class bCCIS
                         Case "TBLCASEEVENT" 'the CCIS type for fetching data from audit table
 
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11003"
+                            ccis.FileType = bExportCCISBase.CCISCourtEventsDetailFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -391,7 +391,7 @@ Public Class bCCIS
                         Case "TBLCASEFEE" 'the CCIS type for fetching data from audit table
 
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11004"
+                            ccis.FileType = bExportCCISBase.CCISFinancialDetailFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -414,7 +414,7 @@ Public Class bCCIS
                         Case "TBLCASEREOPEN"  'the CCIS type for fetching data from audit table
 
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11007"
+                            ccis.FileType = bExportCCISBase.CCISReopenDateHistory
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -437,7 +437,7 @@ Public Class bCCIS
                         Case "TBLCASECHARGE"  'the CCIS type for fetching data from audit table
 
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11010"
+                            ccis.FileType = bExportCCISBase.CCISChargesDetailFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -459,7 +459,7 @@ Public Class bCCIS
                                     ' ExportRecord is cleared here even on a delete, so an 11012
                                     ' delete never carries the export record that the 11010 lookup
                                     ' returned.
-                                    ccis.FileType = "CCIS3.0_11012"
+                                    ccis.FileType = bExportCCISBase.CCISSentenceDetailFile
                                     ccis.ExportRecord = ""
                                     If Not d.CheckIfExists(ccis.FileType, ccis.FileCode, ccis.UpdateType, ccis.RecordKey, ccis.SortDateTime) Then
                                         d.AddCCIS(ccis)
@@ -471,7 +471,7 @@ Public Class bCCIS
                             ' Every charge audit also queues an 11014 record, keyed by its own
                             ' lookup, independently of the 11010/11012 result.
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11014"
+                            ccis.FileType = bExportCCISBase.CCISOBTSFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -494,7 +494,7 @@ Public Class bCCIS
                         Case "TBLCASEPROCESSACTION"  'the CCIS type for fetching data from audit table
 
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11011"
+                            ccis.FileType = bExportCCISBase.CCISWarrantSummonsCapiasDetailFile
                             ccis.SourceTableID = audit.SourceTableID
                             ' Warrant and process action records carry the parent table name and
                             ' ID and are saved with AddCCISWithParent, not AddCCIS.
@@ -521,7 +521,7 @@ Public Class bCCIS
                         Case "TBLCASEPROCESSACTIONCASECHARGE"  'the CCIS type for fetching data from audit table
 
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11011"
+                            ccis.FileType = bExportCCISBase.CCISWarrantSummonsCapiasDetailFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.ParentTableName = audit.ParentTableName
                             ccis.ParentTableID = audit.ParentTableID
@@ -547,7 +547,7 @@ Public Class bCCIS
                             End If
                         Case "TBLCASEJUDGEASSIGNMENTHISTORY"
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11016"
+                            ccis.FileType = bExportCCISBase.CCISJudgeHistoryFile
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)
 
@@ -568,7 +568,7 @@ Public Class bCCIS
 
                         Case "JUDGEMAP"     'the CCIS type for fetching data from audit table
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11020"
+                            ccis.FileType = bExportCCISBase.CCISJudgeFile
                             ' Code-table rows need no database key lookup. File code and key come
                             ' straight from the audit row, and only CheckIfExists gates them.
                             ccis.FileCode = audit.ParentTableName
@@ -589,7 +589,7 @@ Public Class bCCIS
                             End If
                         Case "TBLDOCKETCODE"    'the CCIS type for fetching data from audit table
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11021"
+                            ccis.FileType = bExportCCISBase.CCISDocketMapFile
                             ' For docket codes the file code comes from OldXml, not
                             ' ParentTableName. The key uses the same 15-digit padded form as
                             ' JUDGEMAP.
@@ -606,7 +606,7 @@ Public Class bCCIS
                             End If
                         Case "TBLEVENTTYPE"
                             ccis = New cCCIS
-                            ccis.FileType = "CCIS3.0_11024"
+                            ccis.FileType = bExportCCISBase.CCISCourtEventMapFile
                             ccis.FileCode = audit.OldXml
                             ccis.SourceTableID = audit.SourceTableID
                             ccis.UpdateType = GetUpdateType(audit.Action)

@@ -10,8 +10,8 @@ Public Class bCharge
         Try
             ' The connection string is read on each call, so a value saved through
             ' bConfig.SetValue applies to the next call.
-            Using fl As New dCharge(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
-                Return fl.UpdateCharge(caseChargeID)
+            Using data As New dCharge(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
+                Return data.UpdateCharge(caseChargeID)
             End Using
 
         Catch ex As System.Exception

@@ -7,8 +7,8 @@ Public Class bCitation
     ''' </summary>
     Public Shared Function UpdateCitation(ByVal tcatsLastID As Long, ByVal tcatsFlag As Integer, ByVal citationID As Long) As Boolean
         Try
-            Using fl As New dCitation(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
-                Return fl.UpdateCitation(tcatsLastID, tcatsFlag, citationID)
+            Using data As New dCitation(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
+                Return data.UpdateCitation(tcatsLastID, tcatsFlag, citationID)
             End Using
 
         Catch ex As System.Exception
@@ -23,8 +23,8 @@ Public Class bCitation
     ''' </summary>
     Public Shared Function UpdateCitationSendToTCATSFlag() As Boolean
         Try
-            Using fl As New dCitation(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
-                Return fl.UpdateCitationSendToTCATSFlag()
+            Using data As New dCitation(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
+                Return data.UpdateCitationSendToTCATSFlag()
             End Using
 
         Catch ex As System.Exception
@@ -38,8 +38,8 @@ Public Class bCitation
     ''' </summary>
     Public Shared Function UpdateCitationSendToTCATSFlag(ByVal citationID As Long) As Boolean
         Try
-            Using fl As New dCitation(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
-                Return fl.UpdateCitationSendToTCATSFlag(citationID)
+            Using data As New dCitation(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
+                Return data.UpdateCitationSendToTCATSFlag(citationID)
             End Using
 
         Catch ex As System.Exception
@@ -50,8 +50,8 @@ Public Class bCitation
 
     Public Shared Function UpdateDisposition(ByVal tcatsDisposition As Integer, ByVal citationID As Long) As Boolean
         Try
-            Using fl As New dCitation(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
-                Return fl.UpdateDisposition(tcatsDisposition, citationID)
+            Using data As New dCitation(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
+                Return data.UpdateDisposition(tcatsDisposition, citationID)
             End Using
 
         Catch ex As System.Exception
@@ -66,8 +66,8 @@ Public Class bCitation
     ''' </summary>
     Public Shared Function DeleteCitation(ByVal citationID As Long) As Boolean
         Try
-            Using fl As New dCitation(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
-                Return fl.DeleteCitation(citationID)
+            Using data As New dCitation(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
+                Return data.DeleteCitation(citationID)
             End Using
 
         Catch ex As System.Exception

@@ -9,8 +9,8 @@ Public Class bCompliance
         Try
             ' Both values pass to the data layer unchanged, and Using disposes the data object
             ' even when the update throws.
-            Using fl As New dCompliance(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
-                Return fl.UpdateCompliance(tcatsD6Action, caseComplianceID)
+            Using data As New dCompliance(System.Configuration.ConfigurationManager.AppSettings("ConnectionString"))
+                Return data.UpdateCompliance(tcatsD6Action, caseComplianceID)
             End Using
 
         Catch ex As System.Exception

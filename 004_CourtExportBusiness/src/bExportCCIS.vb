@@ -10,10 +10,6 @@ Imports System.Text.RegularExpressions
 Public Class bExportCCIS
   Inherits bExportCCISBase
 
-#Region "Properties"
-
-#End Region
-
 #Region "Declare Variables"
   Private tCCISs As cCCISs = Nothing
   ''' <summary>
@@ -150,7 +146,6 @@ Public Class bExportCCIS
   ''' the Progress events.
   ''' </summary>
   Public Function ExportData() As Boolean
-    Dim sRunReport As String = String.Empty
     Dim sReportType As String = String.Empty
     Dim sReportCode As String = String.Empty
     Dim iReportRecordCount As Integer = 0
@@ -346,7 +341,6 @@ Public Class bExportCCIS
                                    Optional ByVal psFormat As String = "") As String
     Dim [cChar] As Char
     Dim sFormatedField As String = String.Empty
-    Dim sTypeString As String = String.Empty
     Dim sFormatString As String = String.Empty
     Dim sAlign As String = String.Empty
 
@@ -564,7 +558,7 @@ Public Class bExportCCIS
 
 #End Region
 
-#Region "ExportDeletedCCISCaseDataFileRecord"
+#Region "ExportCCISDeletedCaseDataFileRecord"
   Protected Function ExportCCISDeletedCaseDataFileRecord(ByVal iUpdateType As Integer, ByVal pRow As DataRow) As Boolean
     Dim oStr As StringBuilder = New StringBuilder
     Try
@@ -1898,7 +1892,6 @@ Public Class bExportCCIS
 
 #Region "FormatFileName"
   Public Function FormatFileName(ByVal psReportType As String, ByVal psReportCode As String) As Boolean
-    Dim sQuarter As String = String.Empty
     Dim iFileCreationCount As Integer = 0
     Try
       '=============================================================================================================

@@ -7,7 +7,6 @@ Imports System.Configuration
 Imports Court.Export.Core
 Imports Court.Export.Core.cQuery
 Imports Court.Export.Core.cQuerys
-Imports Court.Export.Core.cQueryKeySelectionCriteria
 Imports Court.Export.Core.cQueryKeys
 Imports Court.Export.Core.cExports
 Imports Court.Export.Core.cExport
@@ -292,7 +291,7 @@ Public MustInherit Class bExportCCISBase
         Try
             ' Splitting on "|" keeps empty entries: "A||B" yields "A", "" and "B", and an empty
             ' parameter string yields one empty code.
-            Dim aCodes() As String = msExportParams.Split(CChar("|"))
+            Dim aCodes() As String = msExportParams.Split("|"c)
             For idx As Integer = 0 To aCodes.Length - 1
                 psCodes.Add(aCodes(idx))
             Next
@@ -349,7 +348,6 @@ Public MustInherit Class bExportCCISBase
 
     Private Function GetQueryD(ByVal sReportType As String) As Boolean
         Dim trQuerys As cQuerys = Nothing
-        Dim sQuery As String = String.Empty
         Try
             If sReportType <> CCISJudgeHistoryFile Then
                 trQuerys = bQuery.GetQuery("Export", sReportType)
