@@ -340,13 +340,13 @@ Public Class dUtil
         End Try
     End Function
 
-    Public Function GetPreviousDate(ByVal previousDate As Date) As Date
+    Public Function GetPreviousDate(ByVal currentDate As Date) As Date
         Try
             ' The date goes as a parameter, so no culture decides its field order. DATEADD handles
             ' month and year boundaries, so the first of a month yields the last day of the month
             ' before.
             Using cmd As Database.DataCommand = NewSqlCommand("SELECT CONVERT(VARCHAR,DATEADD(d,-1,@previousDate),101) AS CurrentDate")
-                cmd.NewParameter.DateTimeParameter("@previousDate", previousDate)
+                cmd.NewParameter.DateTimeParameter("@previousDate", currentDate)
                 Return Date.ParseExact(cmd.ExecuteScalar(), "MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
             End Using
         Catch ex As Exception

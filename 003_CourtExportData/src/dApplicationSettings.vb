@@ -11,8 +11,8 @@ Public Class dApplicationSettings
                                             "SettingValue from tblSetting with (nolock) WHERE SettingGroup = @SettingGroup"
 #End Region
 
-    Public Sub New(ByVal connection As String)
-        MyBase.New(connection)
+    Public Sub New(ByVal connectionString As String)
+        MyBase.New(connectionString)
     End Sub
 
 

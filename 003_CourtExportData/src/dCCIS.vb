@@ -543,8 +543,8 @@ Public Class dCCIS
         Dim caseID As Int64 = 0
         Dim uniformCaseNumber As String = String.Empty
         Dim attPartyID As Int64 = 0
+        Dim clientCasePartyID As Int64 = 0
         Dim clientPartyID As Int64 = 0
-        Dim partyID As Int64 = 0
         Dim casePartyID As Int64 = 0
         Dim casePartySubType As String = String.Empty
         Dim createDate As String = String.Empty
@@ -569,8 +569,8 @@ Public Class dCCIS
                                 casePartyID = 0
                             End If
                         Case "ParentCasePartyID"
-                            If Not Int64.TryParse(xmlReader.ReadString, clientPartyID) Then
-                                clientPartyID = 0
+                            If Not Int64.TryParse(xmlReader.ReadString, clientCasePartyID) Then
+                                clientCasePartyID = 0
                             End If
                         Case "PartyID"
                             If Not Int64.TryParse(xmlReader.ReadString, attPartyID) Then
@@ -620,19 +620,19 @@ Public Class dCCIS
             End If
 
             GetUniformCaseNumber(caseID, uniformCaseNumber, fileCode)
-            GetPartyIDByCasePartyID(clientPartyID, partyID)
+            GetPartyIDByCasePartyID(clientCasePartyID, clientPartyID)
 
-            VerifyNoDuplicateBarNumberClientPartyIDByAttyPartyIDClientPartyID(caseID, attPartyID, partyID)
+            VerifyNoDuplicateBarNumberClientPartyIDByAttyPartyIDClientPartyID(caseID, attPartyID, clientPartyID)
 
-            If uniformCaseNumber.Length > 0 And attPartyID > 0 And partyID > 0 Then
+            If uniformCaseNumber.Length > 0 And attPartyID > 0 And clientPartyID > 0 Then
                 ' The key is 65 characters: the case number padded to 20, then the attorney's
                 ' CasePartyID, the attorney's PartyID and the client's PartyID, each zero-filled
                 ' to 15. A CasePartyID absent from the XML gives fifteen zeros.
-                recordKey = uniformCaseNumber.PadRight(20) & casePartyID.ToString.PadLeft(15, "0"c) & attPartyID.ToString.PadLeft(15, "0"c) & partyID.ToString.PadLeft(15, "0"c)
+                recordKey = uniformCaseNumber.PadRight(20) & casePartyID.ToString.PadLeft(15, "0"c) & attPartyID.ToString.PadLeft(15, "0"c) & clientPartyID.ToString.PadLeft(15, "0"c)
                 ' active is joined as the text True or False, and caseStatus is joined without
                 ' quotes. The field order is positional, so inserting or moving a field shifts
                 ' every field after it.
-                recordParams = caseID.ToString & "|" & partyID.ToString & "|" & attPartyID.ToString & "|" & "'" & casePartySubType & "'" & "|" & createDate & "|" & deactivateDate & "|" & active & "|" & caseStatus
+                recordParams = caseID.ToString & "|" & clientPartyID.ToString & "|" & attPartyID.ToString & "|" & "'" & casePartySubType & "'" & "|" & createDate & "|" & deactivateDate & "|" & active & "|" & caseStatus
                 returnValue = True
             Else
                 recordKey = ""
@@ -1140,7 +1140,7 @@ Public Class dCCIS
                 recordKey = uniformCaseNumber.PadRight(20) & caseDocketID.ToString.PadLeft(15, "0"c)
                 ' The parameters are caseID, sequence number, docket date, docket code ID and
                 ' create date, separated by pipes. The two dates already carry their quotes.
-                recordParams = caseID.ToString & "|" & ccisSequenceNumber.ToString & "|" & docketDate.ToString & "|" & docketCodeID & "|" & createDate
+                recordParams = caseID.ToString & "|" & ccisSequenceNumber.ToString & "|" & docketDate & "|" & docketCodeID & "|" & createDate
                 Return True
             Else
                 recordKey = ""
@@ -1243,7 +1243,7 @@ Public Class dCCIS
             ' and reopenReason is trimmed before it is quoted.
             If uniformCaseNumber.Length > 0 And caseReopenID > 0 Then
                 recordKey = uniformCaseNumber.PadRight(20) & caseReopenID.ToString.PadLeft(15, "0"c)
-                recordParams = caseID.ToString & "|" & reopenDate.ToString & "|" & "'" & reopenReason.Trim & "'" & "|" & reopenCloseDate.ToString
+                recordParams = caseID.ToString & "|" & reopenDate & "|" & "'" & reopenReason.Trim & "'" & "|" & reopenCloseDate
                 Return True
             Else
                 recordKey = ""
@@ -1364,7 +1364,7 @@ Public Class dCCIS
                 recordKey = uniformCaseNumber.PadRight(20) & caseJudgeAssignmentHistoryID.ToString.PadLeft(15, "0"c)
                 ' unassignedDate is the one field that may be an unquoted NULL. Code that reads
                 ' these parameters has to accept both that and quoted dates.
-                recordParams = caseID.ToString & "|" & judgeID.ToString & "|" & assignedDate.ToString & "|" & createDate.ToString & "|" & unassignedDate.ToString
+                recordParams = caseID.ToString & "|" & judgeID.ToString & "|" & assignedDate & "|" & createDate & "|" & unassignedDate
                 Return True
             Else
                 recordKey = ""
@@ -1805,7 +1805,7 @@ Public Class dCCIS
         Dim uniformCaseNumber As String = String.Empty
         Dim chargePhase As String = String.Empty
         Dim initialSequenceNumber As Int64 = 0
-        Dim ccisSequenceNumber As Int64 = 0 ' will be prosequencenumber
+        Dim prosecutorSequenceNumber As Int64 = 0
         Dim courtSequenceNumber As Int64 = 0
         Dim sentenceStatus As String = String.Empty
         Dim sentenceImposedDate As String = String.Empty
@@ -1866,8 +1866,8 @@ Public Class dCCIS
                                 initialSequenceNumber = 0
                             End If
                         Case "ProsecutorSequenceNumber"
-                            If Not Int64.TryParse(xmlReader.ReadString, ccisSequenceNumber) Then
-                                ccisSequenceNumber = 0
+                            If Not Int64.TryParse(xmlReader.ReadString, prosecutorSequenceNumber) Then
+                                prosecutorSequenceNumber = 0
                             End If
                         Case "CourtSequenceNumber"
                             If Not Int64.TryParse(xmlReader.ReadString, courtSequenceNumber) Then
@@ -2027,7 +2027,7 @@ Public Class dCCIS
                 recordKey = uniformCaseNumber.PadRight(20) & initialSequenceNumber.ToString.PadLeft(5, "0"c)
                 ' Every field sits in a fixed position between pipes. Adding, dropping or
                 ' reordering one shifts every later field. Text codes are quoted; numbers are not.
-                recordParams = "'" & chargePhase & "'" & "|" & initialSequenceNumber.ToString & "|" & ccisSequenceNumber.ToString & "|" & courtSequenceNumber.ToString & "|'" & sentenceStatus & "'|" & sentenceImposedDate & "|" & sentenceEffectiveDate & "|'" & confinementTypeCode & "'|'" & minConfinementCode & "'" & "|" & oBTSMinConfinementYears.ToString & "|" & oBTSMinConfinementMonths.ToString & "|" & oBTSMinConfinementDays.ToString & "|'" & maxConfinementCode & "'|" & oBTSMaxConfinementYears.ToString & "|" & oBTSMaxConfinementMonths.ToString & "|" & oBTSMaxConfinementDays.ToString & "|" & oBTSSuspendConfinementYears.ToString & "|" & oBTSSuspendConfinementMonths.ToString & "|" & oBTSSuspendConfinementDays.ToString & "|" & oBTSSuspendProbationYears.ToString & "|" & oBTSSuspendProbationMonths.ToString & "|" & oBTSSuspendProbationDays.ToString & "|'" & probationLengthCode & "'" & "|" & oBTSProbationLengthYears.ToString & "|" & oBTSProbationLengthMonths.ToString & "|" & oBTSProbationLengthDays.ToString & "|" & oBTSCommunityControlYears.ToString & "|" & oBTSCommunityControlMonths.ToString & "|" & oBTSCommunityControlDays.ToString & "|'" & licenseSuspendedCode & "'" & "|" & oBTSLicenseSuspendedYears.ToString & "|" & oBTSLicenseSuspendedMonths.ToString & "|" & oBTSLicenseSuspendedDays.ToString & "|" & oBTSDrugTraffickingTermYears.ToString & "|" & oBTSDrugTraffickingTermMonths.ToString & "|" & oBTSDrugTraffickingTermDays.ToString & "|'" & dLRestrictedCode & "'|'" & licenseRestrictedCode & "'|" & oBTSLicenseRestrictedYears.ToString & "|" & oBTSLicenseRestrictedMonths.ToString & "|" & oBTSLicenseRestrictedDays.ToString & "|" & caseID.ToString & "|" & sentencingJudgeID.ToString & "|'" & probationTypeCode & "'"
+                recordParams = "'" & chargePhase & "'" & "|" & initialSequenceNumber.ToString & "|" & prosecutorSequenceNumber.ToString & "|" & courtSequenceNumber.ToString & "|'" & sentenceStatus & "'|" & sentenceImposedDate & "|" & sentenceEffectiveDate & "|'" & confinementTypeCode & "'|'" & minConfinementCode & "'" & "|" & oBTSMinConfinementYears.ToString & "|" & oBTSMinConfinementMonths.ToString & "|" & oBTSMinConfinementDays.ToString & "|'" & maxConfinementCode & "'|" & oBTSMaxConfinementYears.ToString & "|" & oBTSMaxConfinementMonths.ToString & "|" & oBTSMaxConfinementDays.ToString & "|" & oBTSSuspendConfinementYears.ToString & "|" & oBTSSuspendConfinementMonths.ToString & "|" & oBTSSuspendConfinementDays.ToString & "|" & oBTSSuspendProbationYears.ToString & "|" & oBTSSuspendProbationMonths.ToString & "|" & oBTSSuspendProbationDays.ToString & "|'" & probationLengthCode & "'" & "|" & oBTSProbationLengthYears.ToString & "|" & oBTSProbationLengthMonths.ToString & "|" & oBTSProbationLengthDays.ToString & "|" & oBTSCommunityControlYears.ToString & "|" & oBTSCommunityControlMonths.ToString & "|" & oBTSCommunityControlDays.ToString & "|'" & licenseSuspendedCode & "'" & "|" & oBTSLicenseSuspendedYears.ToString & "|" & oBTSLicenseSuspendedMonths.ToString & "|" & oBTSLicenseSuspendedDays.ToString & "|" & oBTSDrugTraffickingTermYears.ToString & "|" & oBTSDrugTraffickingTermMonths.ToString & "|" & oBTSDrugTraffickingTermDays.ToString & "|'" & dLRestrictedCode & "'|'" & licenseRestrictedCode & "'|" & oBTSLicenseRestrictedYears.ToString & "|" & oBTSLicenseRestrictedMonths.ToString & "|" & oBTSLicenseRestrictedDays.ToString & "|" & caseID.ToString & "|" & sentencingJudgeID.ToString & "|'" & probationTypeCode & "'"
 
                 Return True
             Else
@@ -2110,7 +2110,7 @@ Public Class dCCIS
                 ' The OBTS key shares the charge key's 25-character layout. The parameters are
                 ' caseID, the sequence number and the quoted OBTS number.
                 recordKey = uniformCaseNumber.PadRight(20) & initialSequenceNumber.ToString.PadLeft(5, "0"c)
-                recordParams = caseID.ToString & "|" & initialSequenceNumber.ToString & "|" & "'" & oBTSNumber.ToString & "'"
+                recordParams = caseID.ToString & "|" & initialSequenceNumber.ToString & "|" & "'" & oBTSNumber & "'"
                 Return True
             Else
                 recordKey = ""
@@ -2633,9 +2633,9 @@ Public Class dCCIS
             ' Only types 2 and 3 fill the [@UpdateValue] placeholder. For any other type the text
             ' stays in the command.
             Select Case updateType
-                Case 2
+                Case cCCIS.CCISUpdateType.Update
                     cmdString = cmdString.Replace("[@UpdateValue]", " = 3")
-                Case 3
+                Case cCCIS.CCISUpdateType.Delete
                     cmdString = cmdString.Replace("[@UpdateValue]", " = 2")
             End Select
             Using command As Database.DataCommand = NewSqlCommand(cmdString)
@@ -2648,11 +2648,11 @@ Public Class dCCIS
             ' deletes for type 3. Every path that reaches the end, including an error caught by
             ' the empty Catch, returns False.
             Select Case updateType
-                Case 2
+                Case cCCIS.CCISUpdateType.Update
                     If ccisID <> 0 Then
                         Return True
                     End If
-                Case 3
+                Case cCCIS.CCISUpdateType.Delete
                     If ccisID <> 0 Then
                         DeleteCCIS(ccisID)
                     End If
@@ -2679,11 +2679,11 @@ Public Class dCCIS
             ' day folds into the first one. Types 1 and 3 match only themselves. Any other integer
             ' is written into the SQL as digits.
             Select Case updateType
-                Case 1
+                Case cCCIS.CCISUpdateType.Add
                     cmdString = cmdString.Replace("[@UpdateValue]", " = 1")
-                Case 2
+                Case cCCIS.CCISUpdateType.Update
                     cmdString = cmdString.Replace("[@UpdateValue]", " IN (1,2)")
-                Case 3
+                Case cCCIS.CCISUpdateType.Delete
                     cmdString = cmdString.Replace("[@UpdateValue]", " = 3")
                 Case Else
                     cmdString = cmdString.Replace("[@UpdateValue]", " = " & updateType.ToString)

@@ -7,8 +7,8 @@ Public Class dCCISFinancialDetail
 
     Private _connectionString As String
 
-    Private C_CaseID As Integer = 0
-    Private C_CaseChargeID As Integer = 1
+    Private Const C_CaseID As Integer = 0
+    Private Const C_CaseChargeID As Integer = 1
 
 #Region "Constructors"
     Public Sub New(ByVal connectionString As String)

@@ -79,13 +79,13 @@ Public Class dCitation
     Private Function DataReaderToCitationIDs(ByVal reader As DataReader) As cCitationIDs
         Dim result As New cCitationIDs
         Try
-            Dim cCase As cCitationID
+            Dim citationID As cCitationID
 
             While reader.Read()
-                cCase = New cCitationID
-                cCase.ID = reader.ReadInt64("CitationID")
+                citationID = New cCitationID
+                citationID.ID = reader.ReadInt64("CitationID")
 
-                result.Add(cCase)
+                result.Add(citationID)
             End While
 
             Return result

@@ -54,16 +54,16 @@ Public Class dQuery
         Dim Querys As New cQuerys
         Try
             While reader.Read
-                Dim Queries As New cQuery
+                Dim query As New cQuery
 
-                Queries.QueryID = reader.ReadInt32("QueryID")
-                Queries.QueryKey = reader.ReadString("QueryKey")
-                Queries.Description = reader.ReadString("Description")
-                Queries.LongDescription = reader.ReadString("LongDescription")
-                Queries.QueryType = reader.ReadString("QueryType")
-                Queries.QueryText = reader.ReadString("QueryText")
+                query.QueryID = reader.ReadInt32("QueryID")
+                query.QueryKey = reader.ReadString("QueryKey")
+                query.Description = reader.ReadString("Description")
+                query.LongDescription = reader.ReadString("LongDescription")
+                query.QueryType = reader.ReadString("QueryType")
+                query.QueryText = reader.ReadString("QueryText")
 
-                Querys.Add(Queries)
+                Querys.Add(query)
             End While
             Return Querys
         Catch ex As Exception
@@ -78,8 +78,7 @@ Public Class dQuery
         Dim queryKeys As New cQueryKeys
         Try
             While reader.Read
-                Dim queryKey As String = reader.ReadString("QueryKey")
-                queryKeys.Add(queryKey)
+                queryKeys.Add(reader.ReadString("QueryKey"))
             End While
             Return queryKeys
         Catch ex As Exception

@@ -48,14 +48,14 @@ Public Class dSetting
     ''' fields.
     ''' </summary>
     Private Function DataReaderToSetting(ByVal reader As Database.DataReader) As cSetting
-        Dim Settings As New cSetting
+        Dim setting As New cSetting
         Try
             While reader.Read
-                Settings.SettingGroup = reader.ReadString("SettingGroup")
-                Settings.SettingKey = reader.ReadString("SettingKey")
-                Settings.SettingValue = reader.ReadString("SettingValue")
+                setting.SettingGroup = reader.ReadString("SettingGroup")
+                setting.SettingKey = reader.ReadString("SettingKey")
+                setting.SettingValue = reader.ReadString("SettingValue")
             End While
-            Return Settings
+            Return setting
         Catch ex As Exception
             Throw
         End Try

@@ -30,7 +30,7 @@ Public Class dTCATSID
             Using cmd As Database.DataCommand = NewSqlCommand(_getCitationID)
                 cmd.NewParameter.Int64Parameter("@citationID", citationID)
                 Using reader As Database.DataReader = cmd.ExecuteReader
-                    Return DataReaderToTCATSs(reader)
+                    Return DataReaderToTCATSIDs(reader)
                 End Using
             End Using
         Catch ex As Exception
@@ -43,7 +43,7 @@ Public Class dTCATSID
             Using cmd As Database.DataCommand = NewSqlCommand(_getCitationIDByCaseCharge)
                 cmd.NewParameter.Int64Parameter("@caseChargeID", caseChargeID)
                 Using reader As Database.DataReader = cmd.ExecuteReader
-                    Return DataReaderToTCATSs(reader)
+                    Return DataReaderToTCATSIDs(reader)
                 End Using
             End Using
         Catch ex As Exception
@@ -60,7 +60,7 @@ Public Class dTCATSID
             Using cmd As Database.DataCommand = NewSqlCommand(_getCitationIDByParty)
                 cmd.NewParameter.Int64Parameter("@partyID", partyID)
                 Using reader As Database.DataReader = cmd.ExecuteReader
-                    Return DataReaderToTCATSs(reader)
+                    Return DataReaderToTCATSIDs(reader)
                 End Using
             End Using
         Catch ex As Exception
@@ -77,7 +77,7 @@ Public Class dTCATSID
             Using cmd As Database.DataCommand = NewSqlCommand(_getCitationIDByCaseParty)
                 cmd.NewParameter.Int64Parameter("@casePartyID", casePartyID)
                 Using reader As Database.DataReader = cmd.ExecuteReader
-                    Return DataReaderToTCATSs(reader)
+                    Return DataReaderToTCATSIDs(reader)
                 End Using
             End Using
         Catch ex As Exception
@@ -94,7 +94,7 @@ Public Class dTCATSID
             Using cmd As Database.DataCommand = NewSqlCommand(_getCitationIDByCaseCompliance)
                 cmd.NewParameter.Int64Parameter("@caseComplianceID", caseComplianceID)
                 Using reader As Database.DataReader = cmd.ExecuteReader
-                    Return DataReaderToTCATSs(reader)
+                    Return DataReaderToTCATSIDs(reader)
                 End Using
             End Using
         Catch ex As Exception
@@ -102,7 +102,7 @@ Public Class dTCATSID
         End Try
     End Function
 
-    Private Function DataReaderToTCATSs(ByVal reader As Database.DataReader) As cTCATSIDs
+    Private Function DataReaderToTCATSIDs(ByVal reader As Database.DataReader) As cTCATSIDs
         Dim tcatsIDs As New cTCATSIDs
         Try
             While reader.Read
